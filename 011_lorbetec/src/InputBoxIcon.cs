@@ -1,0 +1,16 @@
+#region ' Namespaces
+
+using System.Windows.Forms;
+using DevComponents.DotNetBar;
+
+#endregion
+
+namespace lorbetec
+{
+	#region ' Members
+
+	public enum InputBoxIcon { None, Error, Exclamation, Information, Question, Flag }
+
+	#endregion
+
+}
