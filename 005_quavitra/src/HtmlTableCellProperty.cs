@@ -3,7 +3,6 @@
 using System;
 using System.Drawing;
 using System.Runtime.CompilerServices;
-using DevComponents.DotNetBar;
 
 
 
