@@ -34,6 +34,8 @@ namespace HtmlHelpContentTree
 
 			StringBuilder contentTreeBuilder = new StringBuilder();
 			TextWriter tw = new StringWriter(contentTreeBuilder);
+			// The corrections below match "\r\n"; XmlTextWriter ends lines with the writer's NewLine.
+			tw.NewLine = "\r\n";
 
 			//2. Building content tree xml string
 			XmlTextWriter writer = new XmlTextWriter(tw);
