@@ -10,6 +10,7 @@ using HtmlAgilityPack;
 using lorbetec;
 using System.Runtime.InteropServices;
 using HtmlHelpContentTree;
+using HtmlDocument = HtmlAgilityPack.HtmlDocument;
 
 namespace HHPEditor
 {
@@ -181,8 +182,10 @@ namespace HHPEditor
                     {
                         FileProcessed(Path.GetFileName(htmlFile), new ProgressEventArgs(counter, _htmlFiles.Count));
 
-                        string fullFilename = Path.Combine(destDirectory.FullName, Path.GetFileName(htmlFile));
-                        PrepareHtmlFile(fullFilename, lang.LanguageEncoding);
+                        string fullFilename = Path.Combine(destDirectory.FullName, Utils.GetRelativePath(htmlFile, currentDirectory.FullName));
+                        // Pages outside the project folder are not part of the copy and are left alone.
+                        if (Utils.IsChildPath(htmlFile, currentDirectory.FullName))
+                            PrepareHtmlFile(fullFilename, lang.LanguageEncoding);
                     }
                 }
 

@@ -138,9 +138,8 @@ namespace HHPEditor
         }
         private bool ProcessMAPPINGS(Sections sec, string line)
         {
-            // Both directives go into MappingIncludes with the keyword and one following character
-            // cut off. "#include map.h" gives "map.h", and "#define" is cut at 8. Any other line
-            // aborts the read.
+            // "#include map.h" goes into MappingIncludes as "map.h"; "#define IDH_X 100" goes
+            // into Mappings as IDH_X = 100. Any other line aborts the read.
             if (line.ToLower().StartsWith("#include"))
             {
                 hhp.MappingIncludes.Add(line.Substring(9));
@@ -148,7 +147,8 @@ namespace HHPEditor
             }
             else if (line.ToLower().StartsWith("#define"))
             {
-                hhp.MappingIncludes.Add(line.Substring(8));
+                string[] kv = line.Substring(8).Trim().Split(new char[] { ' ', '\t' }, 2, StringSplitOptions.RemoveEmptyEntries);
+                hhp.Mappings.Add(kv[0], kv[1].Trim());
                 return true;
             }
             else
