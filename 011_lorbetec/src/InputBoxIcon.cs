@@ -9,7 +9,7 @@ namespace lorbetec
 {
 	#region ' Members
 
-	public enum InputBoxIcon { None, Error, Exclamation, Information, Question, Flag }
+	public enum InputBoxIcon { None, Error, Exclamation, Information, Question, Flag, QuestionFolder }
 
 	#endregion
 

@@ -6,6 +6,7 @@ using System.Text;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using HtmlAgilityPack;
+using HtmlDocument = HtmlAgilityPack.HtmlDocument;
 using System.Xml;
 using System.Web;
 using Microsoft.Win32;
