@@ -125,8 +125,9 @@ namespace BrireRenCustomAction
 
 			try
 			{
-				string locationFile = (string)savedState["HelpEditorLocationFile"];
-
+				// Mono keeps no install state between runs: then the path is worked out again.
+				string locationFile = (string)savedState["HelpEditorLocationFile"]
+					?? Path.Combine(Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), "BrireRen"), "HelpEditorLocation.txt");
 
 				if (File.Exists(locationFile))
 				{
