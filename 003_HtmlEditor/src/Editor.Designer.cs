@@ -5,7 +5,6 @@ using System.Runtime.InteropServices;
 
 using quavitra;
 using lorbetec;
-using ProjectUtil;
 
 using ScintillaNet;
 
@@ -177,8 +176,10 @@ namespace HtmlEditor
 		private const int EM_CANPASTE = 0x0432;
 		private const int EM_CANUNDO = 0x0C6;
 		private const int EM_CANREDO = 0x0455;
-		[DllImport("USER32.dll")]
-		private static extern int SendMessage(IntPtr hWnd, int msg, int wp, int lp);
+		private static int SendMessage(IntPtr hWnd, int msg, int wp, int lp)
+		{
+			return ((Scintilla)Control.FromHandle(hWnd)).SendMessage(msg, wp, lp);
+		}
 
 		private ToolStripMenuItem MenuItemFilePageSetup;
 		private ToolStrip toolStripFormat;
