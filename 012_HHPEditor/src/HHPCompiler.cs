@@ -591,6 +591,8 @@ namespace HHPEditor
 
             // Get files from Index
             string indexFile = _hhp.Options.IndexFile;
+            if (indexFile != null && Path.GetDirectoryName(indexFile).Length == 0)
+                indexFile = Path.Combine(Path.GetDirectoryName(_hhp.Filename), indexFile);
             List<IndexItem> indexItems = HHKParser.ParseHHK(indexFile);
             foreach (IndexItem i in indexItems)
             {
@@ -626,7 +628,7 @@ namespace HHPEditor
                 foreach (HtmlNode node in al)
                 {
                     href = node.GetAttributeValue("href", string.Empty);
-                    fullHref = Utils.FullFilenameFromHref(href, Path.GetDirectoryName(_hhp.Filename));
+                    fullHref = Utils.FullFilenameFromHref(href, Path.GetDirectoryName(filename));
                     // Recursion follows only newly added files, so each page is scanned once and
                     // link cycles end.
                     if (AddFileToFilelist(fullHref))
@@ -661,8 +663,9 @@ namespace HHPEditor
                     if (File.Exists(filename))
                     {
                         // Paths are lowercased so that duplicates differing only in case are
-                        // stored once. The list therefore holds lowercase paths.
-                        filename = filename.ToLower();
+                        // stored once, where the file system ignores case (on one that does not,
+                        // the lowercased path would name no file, and the path is kept as it is).
+                        if (File.Exists(filename.ToLower())) filename = filename.ToLower();
                         if (!_htmlFiles.Contains(filename))
                         {
                             _htmlFiles.Add(filename);

@@ -419,6 +419,8 @@ namespace HHPEditor
             // Builds a new list on every call, so the string constructor and LanguageExists each
             // pay for a full scan.
             CultureInfo[] cultures = CultureInfo.GetCultures(CultureTypes.InstalledWin32Cultures);
+            // Mono reports no Win32 cultures: there the specific cultures stand for them.
+            if (cultures.Length == 0) cultures = CultureInfo.GetCultures(CultureTypes.SpecificCultures);
 
             foreach (CultureInfo ci in cultures)
             {
