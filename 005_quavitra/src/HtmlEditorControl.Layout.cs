@@ -273,11 +273,11 @@ namespace quavitra
     }
 
     /// <summary>Lays out the children of a block element from y on; inline runs are gathered into lines.</summary>
-    private void LayoutBlock(HtmlNode block, float x, float width, ref float y, RunStyle style)
+    private void LayoutBlock(HtmlNode block, float x, float width, ref float y, RunStyle style, string alignOverride = null)
     {
       List<Atom> atoms = new List<Atom>();
       bool lastSpace = true;
-      string align = AlignOf(block);
+      string align = alignOverride ?? AlignOf(block);
       int item = 0;
       foreach (HtmlNode c in block.ChildNodes)
       {

@@ -30,7 +30,7 @@ namespace quavitra
     private class Snapshot { public string Html; public int Anchor, Caret; public bool Typing; }
     private List<Snapshot> _undo = new List<Snapshot>();
     private List<Snapshot> _redo = new List<Snapshot>();
-    private bool _lastWasTyping;
+    private bool _lastWasTyping, _lastWasDeleting;
 
     private static string _clipHtml, _clipText;
 
@@ -156,9 +156,10 @@ namespace quavitra
     #region Change bookkeeping
 
     /// <summary>Keeps the page as it is before a change, for Undo.</summary>
-    internal void BeginChange(bool typing = false)
+    internal void BeginChange(bool typing = false, bool deleting = false)
     {
-      if (typing && _lastWasTyping && _undo.Count > 0) return;
+      if (typing && _lastWasTyping && _lastWasDeleting == deleting && _undo.Count > 0) return;
+      _lastWasDeleting = deleting;
       _undo.Add(new Snapshot { Html = WriteSource(), Anchor = ToGlobal(_anchor), Caret = ToGlobal(_caret) });
       if (_undo.Count > 100) _undo.RemoveAt(0);
       _redo.Clear();
@@ -371,7 +372,7 @@ namespace quavitra
       if (HasSelection || _selectedElement != null) { DeleteSelection(); return; }
       TextPos c = _caret;
       if (c.IsEmpty) return;
-      BeginChange(true);
+      BeginChange(true, true);
       if (c.Offset > 0)
         _caret = DeleteRange(new TextPos(c.Node, c.Offset - 1), c);
       else
@@ -397,7 +398,7 @@ namespace quavitra
       if (HasSelection || _selectedElement != null) { DeleteSelection(); return; }
       TextPos c = _caret;
       if (c.IsEmpty) return;
-      BeginChange(true);
+      BeginChange(true, true);
       int len = TextOf(c.Node).Length;
       if (c.Offset < len)
         DeleteRange(c, new TextPos(c.Node, c.Offset + 1));
@@ -418,7 +419,7 @@ namespace quavitra
       EndChange();
     }
 
-    internal void Enter()
+    internal void PressEnter()
     {
       BeginChange();
       RemoveSelected();
@@ -700,7 +701,7 @@ namespace quavitra
         case Keys.End: MoveCaret(e.Control ? LastPos() : LineEdge(true), shift); break;
         case Keys.Delete: if (_designMode) DeleteForward(); break;
         case Keys.Back: if (_designMode) Backspace(); break;
-        case Keys.Enter: if (_designMode) { if (shift) InsertBreak(); else Enter(); } break;
+        case Keys.Enter: if (_designMode) { if (shift) InsertBreak(); else PressEnter(); } break;
         default:
           if (e.Control && !e.Alt)
           {
