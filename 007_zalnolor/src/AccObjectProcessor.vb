@@ -2238,6 +2238,8 @@ L1:
                         strTabPageClass = TypeName(objTabPageX)
                         ' Removing class from class name
                         If strTabPageClass.EndsWith("Class") Then strTabPageClass = strTabPageClass.Substring(0, strTabPageClass.Length - 5)
+                        ' Access names a tab page "Page"; the capture and the XML readers look for "TabPage".
+                        If strTabPageClass = "Page" Then strTabPageClass = "TabPage"
 
                         ' Set the left margin to the given left.
                         Call GetControlRectangleInTwips(theControl, lngTabPageLeft, lngTabPageTop, lngTabPageWidth, lngTabPageHigh)

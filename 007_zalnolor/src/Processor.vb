@@ -10,7 +10,7 @@ Imports System.Xml
 Imports System.Xml.Xsl
 Imports HtmlAgilityPack
 Imports HtmlHelpContentTree
-Imports UnidecodeSharp
+Imports BinaryAnalysis.UnidecodeSharp
 Imports System.Text.RegularExpressions
 
 Imports hgaddin2

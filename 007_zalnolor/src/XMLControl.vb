@@ -42,6 +42,26 @@ Public Class XmlControl
     Private mFormOffset As Drawing.Rectangle
     Private mNavigationSubformHeight As Integer
 
+    Public Sub New()
+        mcolControls = New Collection
+        mstrTagName = String.Empty
+        mstrClassName = String.Empty
+        mstrOriginalClassName = String.Empty
+        mstrControlType = String.Empty
+        mstrName = String.Empty
+        mstrHtmlBookMarkName = String.Empty
+        mstrText = String.Empty
+        mstrDescription = String.Empty
+        mstrControlSectionName = String.Empty
+        mstrParentControlName = String.Empty
+        mstrPicFullPath = String.Empty
+        mstrIndexes = String.Empty
+        mfVisible = True
+        mintTabIndex = -1
+        mintTabLeft = -1
+        mintTabPageIndex = -1
+    End Sub
+
     Public Property FormOffset() As Drawing.Rectangle
         Get
             Return Me.mFormOffset

@@ -1,5 +1,5 @@
 #If DEBUG Then
-Imports ExceptionManagerNS.ExceptionManager
+Imports ExceptionManager
 #End If
 Imports new_article_model
 Imports System.Xml
