@@ -1,0 +1,255 @@
+using System;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using HtmlEditor;
+using quavitra;
+using ScintillaNet;
+using Xunit;
+
+namespace HtmlEditor.Tests
+{
+    /// <summary>
+    /// The Editor as Program.Main makes it (Editor(file), shown), driven through its menu handlers.
+    /// </summary>
+    public class EditorTests
+    {
+        private const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
+
+        private static string NewPage(string body)
+        {
+            string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+            Directory.CreateDirectory(dir);
+            string file = Path.Combine(dir, "page.htm");
+            File.WriteAllText(file, "<html><head><title>Test page</title></head><body>" + body + "</body></html>");
+            return file;
+        }
+
+        private static void Pump(Func<bool> done)
+        {
+            DateTime until = DateTime.Now.AddSeconds(10);
+            while (!done() && DateTime.Now < until) { Application.DoEvents(); System.Threading.Thread.Sleep(10); }
+            Assert.True(done(), "timed out");
+        }
+
+        private static Editor Open(string file)
+        {
+            Editor editor = new Editor(file);
+            editor.Show();
+            Pump(() => Design(editor).FileName == file && Design(editor).ReadyState == "complete");
+            Application.DoEvents();
+            return editor;
+        }
+
+        private static T Get<T>(Editor editor, string field) { return (T)typeof(Editor).GetField(field, Any).GetValue(editor); }
+        private static HtmlEditorControl Design(Editor editor) { return Get<HtmlEditorControl>(editor, "htmlEditorControl"); }
+        private static Scintilla Code(Editor editor) { return Get<Scintilla>(editor, "HtmlCodeViewer"); }
+
+        private static void Click(Editor editor, string handler)
+        {
+            typeof(Editor).GetMethod(handler, Any).Invoke(editor, new object[] { null, EventArgs.Empty });
+            Application.DoEvents();
+        }
+
+        // A user's keys on the design surface.
+        private static void Key(Control c, Keys keys) { typeof(Control).GetMethod("OnKeyDown", Any).Invoke(c, new object[] { new KeyEventArgs(keys) }); }
+        private static void Type(Control c, string text)
+        {
+            foreach (char ch in text) typeof(Control).GetMethod("OnKeyPress", Any).Invoke(c, new object[] { new KeyPressEventArgs(ch) });
+        }
+
+        private static string Save(Editor editor)
+        {
+            Click(editor, "MenuItemFileSave_Click");
+            return File.ReadAllText(Design(editor).FileName);
+        }
+
+        private static void Close(Editor editor)
+        {
+            Design(editor).Dirty = false;
+            Code(editor).Tag = "";
+            editor.Dispose();
+        }
+
+        // Answers the next modal dialog of type T (a timer runs inside its message loop).
+        private static void Answer<T>(Action<T> fill) where T : Form
+        {
+            Timer timer = new Timer { Interval = 50 };
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    T dialog = f as T;
+                    if (dialog == null || !dialog.Visible) continue;
+                    timer.Stop();
+                    fill(dialog);
+                    dialog.DialogResult = DialogResult.OK;
+                    return;
+                }
+            };
+            timer.Start();
+        }
+
+        [Fact]
+        public void OpenTypeSaveAndReadBack()
+        {
+            string file = NewPage("<p>Hello world</p>");
+            Editor editor = Open(file);
+            Assert.Equal("HTML Editor - " + file, editor.Text);
+            HtmlEditorControl design = Design(editor);
+            Key(design, Keys.Control | Keys.End);
+            Type(design, " again");
+            Assert.True(design.Dirty);
+            string saved = Save(editor);
+            Assert.Contains("Hello world again", saved);
+            Assert.DoesNotContain("<base", saved);
+            Assert.False(design.Dirty);
+            Close(editor);
+        }
+
+        [Fact]
+        public void CodeViewShowsTheTidiedSourceAndSavesItsEdits()
+        {
+            string file = NewPage("<P>one<P>two");
+            Editor editor = Open(file);
+            Click(editor, "MenuItemViewCode_Click");
+            Scintilla code = Code(editor);
+            Assert.True(code.Visible);
+            Assert.Contains("<title>Test page</title>", code.Text);
+            Assert.Contains("two</p>", code.Text.ToLowerInvariant().Replace("\r", "").Replace("\n", ""));
+            Assert.DoesNotContain("<base", code.Text);
+            Assert.Equal("", (string)code.Tag);
+
+            code.Text = code.Text.Replace("two", "three");
+            Assert.Equal("Dirty", (string)code.Tag);
+            Assert.Contains("three", Save(editor));
+            Close(editor);
+        }
+
+        [Fact]
+        public void UndoRestoresInDesignAndInCode()
+        {
+            Editor editor = Open(NewPage("<p>Hello</p>"));
+            HtmlEditorControl design = Design(editor);
+            string before = design.GetDocumentSource();
+            Key(design, Keys.Control | Keys.End);
+            Type(design, "X");
+            Click(editor, "MenuItemEditUndo_Click");
+            Assert.Equal(before, design.GetDocumentSource());
+
+            Click(editor, "MenuItemViewCode_Click");
+            Scintilla code = Code(editor);
+            string source = code.Text;
+            code.SelectionStart = source.IndexOf("Hello");
+            code.SelectionLength = 5;
+            Click(editor, "MenuItemEditCut_Click");
+            Assert.DoesNotContain("Hello", code.Text);
+            Click(editor, "MenuItemEditUndo_Click");
+            Assert.Equal(source, code.Text);
+            Click(editor, "MenuItemEditRedo_Click");
+            Assert.DoesNotContain("Hello", code.Text);
+            Close(editor);
+        }
+
+        [Fact]
+        public void CodeViewClipboardCommandsReachTheViewer()
+        {
+            Editor editor = Open(NewPage("<p>Hello</p>"));
+            Click(editor, "MenuItemViewCode_Click");
+            Scintilla code = Code(editor);
+            code.SelectionStart = code.Text.IndexOf("Hello");
+            code.SelectionLength = 5;
+            Click(editor, "MenuItemEditCopy_Click");
+            Assert.Equal("Hello", Clipboard.GetText());
+            code.SelectionLength = 0;
+            Click(editor, "MenuItemEditPaste_Click");
+            Assert.Contains("HelloHello", code.Text);
+            Close(editor);
+        }
+
+        [Fact]
+        public void BaseTagIsAddedForTheFolderAndOnlyTheTempOneRemoved()
+        {
+            string html = Editor.SetBaseTag("<html><head><link href=\"a.css\"></head><body></body></html>", "/site");
+            Assert.Contains("<base href=\"/site\\\" temp=\"1\"><link", html);
+            Editor.RemoveTempBaseTag(ref html);
+            Assert.DoesNotContain("<base", html);
+
+            string own = "<html><head><base href=\"x/\"></head></html>";
+            string kept = own;
+            Editor.RemoveTempBaseTag(ref kept);
+            Assert.Same(own, kept);
+            Assert.Contains("<head><base", Editor.SetBaseTag("<p>x</p>", "/d"));
+        }
+
+        [Fact]
+        public void CommandLineFileIsLoadedOnceOnReadyState()
+        {
+            string file = NewPage("<p>Hello</p>");
+            Editor editor = Open(file);
+            HtmlEditorControl design = Design(editor);
+            Key(design, Keys.Control | Keys.End);
+            Type(design, "X");
+            // A later load raises ReadyStateChanged again; the file must not be read again.
+            design.LoadDocument(design.GetDocumentSource());
+            Pump(() => design.ReadyState == "complete");
+            Application.DoEvents();
+            Assert.Contains("HelloX", design.GetDocumentSource());
+            Close(editor);
+        }
+
+        [Fact]
+        public void InsertCommandsGoIntoTheSavedPage()
+        {
+            Editor editor = Open(NewPage("<p>Hello</p>"));
+            HtmlEditorControl design = Design(editor);
+            Key(design, Keys.Control | Keys.End);
+            Click(editor, "MenuItemInsertBreak_Click");
+            Click(editor, "MenuItemInsertLine_Click");
+            string saved = Save(editor).ToLowerInvariant();
+            Assert.Contains("<br", saved);
+            Assert.Contains("<hr", saved);
+            Close(editor);
+        }
+
+        [Fact]
+        public void FormatCommandsGoIntoTheSavedPage()
+        {
+            Editor editor = Open(NewPage("<p>Hello</p>"));
+            Click(editor, "MenuItemEditSelectAll_Click");
+            Click(editor, "MenuItemFontBold_Click");
+            Click(editor, "MenuItemParagraphOrderedList_Click");
+            Click(editor, "MenuItemParagraphJustifyCenter_Click");
+            string saved = Save(editor).ToLowerInvariant();
+            Assert.Matches("<(b|strong)>", saved);
+            Assert.Contains("<ol", saved);
+            Assert.Contains("center", saved);
+            Close(editor);
+        }
+
+        [Fact]
+        public void TableCommandsGoIntoTheSavedPage()
+        {
+            Editor editor = Open(NewPage("<p>Hello</p>"));
+            Key(Design(editor), Keys.Control | Keys.End);
+            Answer<TablePropertyForm>(dialog =>
+            {
+                HtmlTableProperty p = dialog.TableProperties;
+                p.TableRows = 2;
+                p.TableColumns = 3;
+                p.CaptionText = "Prices";
+                dialog.TableProperties = p;
+            });
+            Click(editor, "MenuItemTableInsertTable_Click");
+            string saved = Save(editor).ToLowerInvariant();
+            Assert.Contains("<caption>prices</caption>", saved);
+            Assert.Equal(2, saved.Split(new[] { "<tr" }, StringSplitOptions.None).Length - 1);
+            Assert.Equal(6, saved.Split(new[] { "<td" }, StringSplitOptions.None).Length - 1);
+
+            Click(editor, "MenuItemSelectRow_Click");
+            Click(editor, "MenuItemMergeCells_Click");
+            Assert.Contains("colspan=\"3\"", Save(editor).ToLowerInvariant());
+            Close(editor);
+        }
+    }
+}
