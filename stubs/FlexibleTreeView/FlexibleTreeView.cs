@@ -1214,6 +1214,7 @@ namespace ARMSoft.FlexibleTreeView
 		{
 			if (target == null) return;
 			BeginUpdate();
+			Node focused = _focused;
 			try
 			{
 				Node after = null;
@@ -1233,7 +1234,8 @@ namespace ARMSoft.FlexibleTreeView
 				}
 				_selection.Clear();
 				foreach (Node n in nodes) if (n.Treeview == this) _selection.Add(n);
-				if (_selection.Count > 0) SetFocused(_selection[_selection.Count - 1]);
+				if (focused != null && focused.Treeview == this) _focused = focused;
+				if (_selection.Count > 0 && !_selection.Contains(_focused)) SetFocused(_selection[_selection.Count - 1]);
 			}
 			finally { EndUpdate(); }
 		}
