@@ -253,14 +253,14 @@ namespace quavitra
       return _textStart[i] + Math.Min(p.Offset, TextOf(p.Node).Length);
     }
 
-    internal TextPos FromGlobal(int g)
+    internal TextPos FromGlobal(int g, bool preferNext = false)
     {
       List<HtmlNode> l = Texts;
       if (l.Count == 0) return new TextPos();
       for (int i = 0; i < l.Count; i++)
       {
         int len = TextOf(l[i]).Length;
-        if (g <= _textStart[i] + len)
+        if (g < _textStart[i] + len || (!preferNext || i == l.Count - 1) && g == _textStart[i] + len)
           return new TextPos(l[i], Math.Max(0, g - _textStart[i]));
       }
       HtmlNode last = l[l.Count - 1];
