@@ -48,6 +48,7 @@ namespace HtmlHelpContentTree
 			t.Text = "&Topics:";
 			t.SetBounds(12, 42, 70, 20);
 			lstTopics.Name = "lstTopics";
+			lstTopics.BackColor = SystemColors.Window;
 			lstTopics.SetBounds(12, 62, 279, 130);
 			lstTopics.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
 

@@ -20,6 +20,7 @@ namespace HtmlHelpContentTree
 			btnCancel = new Button();
 
 			lstTopics.Name = "lstTopics";
+			lstTopics.BackColor = SystemColors.Window;
 			lstTopics.SetBounds(12, 12, 360, 160);
 			lstTopics.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
 			lstTopics.DoubleClick += delegate { if (lstTopics.SelectedIndex >= 0) { DialogResult = DialogResult.OK; Close(); } };
