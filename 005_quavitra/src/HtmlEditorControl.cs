@@ -673,6 +673,8 @@ namespace quavitra
       base.OnDoubleClick(e);
     }
 
+    protected override bool IsInputChar(char charCode) { return _designMode || base.IsInputChar(charCode); }
+
     protected override bool IsInputKey(Keys keyData)
     {
       switch (keyData & Keys.KeyCode)
