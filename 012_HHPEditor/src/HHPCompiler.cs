@@ -11,6 +11,7 @@ using lorbetec;
 using System.Runtime.InteropServices;
 using HtmlHelpContentTree;
 using HtmlDocument = HtmlAgilityPack.HtmlDocument;
+using Utils = lorbetec.Utils;
 
 namespace HHPEditor
 {

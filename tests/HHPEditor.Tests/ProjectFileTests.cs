@@ -4,6 +4,9 @@ using System.Resources;
 using HHPEditor;
 using Xunit;
 
+// HHPReader and HelpCaptureOptions share process-wide state: one test at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace HHPEditor.Tests
 {
     public class ProjectFileTests
