@@ -436,7 +436,25 @@ namespace ARMSoft.FlexibleTreeView
 			_rowOf.Clear();
 			int top = 0;
 			using (Graphics g = CreateGraphics())
+			{
 				AddRows(_root, 0, ref top, g);
+				bool sized = false;
+				foreach (ColumnBox box in _cols)
+				{
+					if (box.Column == null || !box.Column.AutoSize) continue;
+					int w = 20;
+					foreach (Row r in _rows)
+					{
+						int cw = 4 + (box == _cols[0] ? ContentIndent(r.Node, r.Level) : 0);
+						foreach (NodeControl nc in NodeControls)
+							if (nc.Visible && nc.ColumnId == box.Id && !(nc is NodePopupContainer)) cw += nc.MeasureWidth(r.Node, g);
+						w = Math.Max(w, cw);
+					}
+					box.Column.SetWidthSilently(w);
+					sized = true;
+				}
+				if (sized) BuildColumnBoxes();
+			}
 			_contentHeight = top;
 			int view = ClientSize.Height - HeaderH;
 			bool need = _contentHeight > view && view > 0;
@@ -864,6 +882,7 @@ namespace ARMSoft.FlexibleTreeView
 			if (_dragCandidate != null && e.Button == MouseButtons.Left && _selection.Count > 1 && (ModifierKeys & (Keys.Control | Keys.Shift)) == 0)
 				SelectNodeCore(_dragCandidate, true);
 			_dragCandidate = null;
+			_resizing = null;
 			base.OnMouseUp(e);
 		}
 
@@ -877,9 +896,22 @@ namespace ARMSoft.FlexibleTreeView
 			OnNodesChanged();
 		}
 
+		private TreeColumn _resizing;
+		private int _resizeX, _resizeWidth;
+
+		private TreeColumn ColumnEdgeAt(int x)
+		{
+			foreach (ColumnBox col in _cols)
+				if (col.Column != null && Math.Abs(x - (col.X + col.Width)) <= 3) return col.Column;
+			return null;
+		}
+
+		/// <summary>A press on a column's right edge starts resizing it; elsewhere it sorts.</summary>
 		private void HeaderClick(MouseEventArgs e)
 		{
 			if (e.Button != MouseButtons.Left) return;
+			_resizing = ColumnEdgeAt(e.X);
+			if (_resizing != null) { _resizeX = e.X; _resizeWidth = _resizing.Width; return; }
 			foreach (ColumnBox col in _cols)
 			{
 				if (col.Column == null || e.X < col.X || e.X >= col.X + col.Width || !col.Column.Sortable) continue;
@@ -889,6 +921,12 @@ namespace ARMSoft.FlexibleTreeView
 
 		protected override void OnMouseMove(MouseEventArgs e)
 		{
+			if (_resizing != null)
+			{
+				if (e.Button == MouseButtons.Left) { _resizing.AutoSize = false; _resizing.Width = Math.Max(10, _resizeWidth + e.X - _resizeX); return; }
+				_resizing = null;
+			}
+			Cursor = e.Y < HeaderH && ColumnEdgeAt(e.X) != null ? Cursors.VSplit : Cursors.Default;
 			if (_dragCandidate != null && e.Button == MouseButtons.Left && DragDropOptions.AllowDrag)
 			{
 				Size ds = SystemInformation.DragSize;
@@ -1264,6 +1302,27 @@ namespace ARMSoft.FlexibleTreeView
 			}
 			finally { DragDropState.IsDragging = false; }
 			return over.Effect;
+		}
+
+		/// <summary>Test hooks: a mouse press, a double click (MouseDoubleClick then DoubleClick) and a
+		/// key press (KeyDown then KeyUp) at client point p, run as the real ones are.</summary>
+		internal void SimulateMouseDown(MouseButtons button, Point p)
+		{
+			OnMouseDown(new MouseEventArgs(button, 1, p.X, p.Y, 0));
+			OnMouseUp(new MouseEventArgs(button, 1, p.X, p.Y, 0));
+		}
+
+		internal void SimulateDoubleClick(Point p)
+		{
+			SimulateMouseDown(MouseButtons.Left, p);
+			OnMouseDoubleClick(new MouseEventArgs(MouseButtons.Left, 2, p.X, p.Y, 0));
+			OnDoubleClick(EventArgs.Empty);
+		}
+
+		internal void SimulateKey(Keys keyData)
+		{
+			OnKeyDown(new KeyEventArgs(keyData));
+			OnKeyUp(new KeyEventArgs(keyData));
 		}
 
 		/// <summary>The data object a drag of these nodes carries (CreateDragDataObject).</summary>

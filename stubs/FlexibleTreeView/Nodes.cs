@@ -129,14 +129,14 @@ namespace ARMSoft.FlexibleTreeView.Nodes
 		public void Select(bool pClearOthers)
 		{
 			FlexibleTreeView t = Treeview;
-			if (t != null) t.SelectNodeCore(this, pClearOthers);
+			if (t != null && !IsRoot) t.SelectNodeCore(this, pClearOthers);
 		}
 
 		/// <summary>Makes this node the focused one (selecting only it unless it is already selected).</summary>
 		public void Focus()
 		{
 			FlexibleTreeView t = Treeview;
-			if (t != null) t.SelectNodeCore(this, !IsSelected);
+			if (t != null && !IsRoot) t.SelectNodeCore(this, !IsSelected);
 		}
 
 		/// <summary>Expands the ancestors and scrolls the node into view.</summary>

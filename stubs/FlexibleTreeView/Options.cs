@@ -245,6 +245,7 @@ namespace ARMSoft.FlexibleTreeView.Column
 		public ColumnStyle Style { get; } = new ColumnStyle();
 
 		internal void SetSortOrderSilently(SortOrder order) { _sortOrder = order; }
+		internal void SetWidthSilently(int width) { _width = width; }
 	}
 
 	public class ColumnStyle
