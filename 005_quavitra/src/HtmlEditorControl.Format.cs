@@ -197,6 +197,7 @@ namespace quavitra
     /// <summary>Sets a CSS property on the selected text through a span of its own.</summary>
     private void SetInlineStyle(string prop, Func<HtmlNode, string> value)
     {
+      if (!HasSelection) return;
       ChangeKeepingSelection(() =>
       {
         foreach (HtmlNode t in SplitSelection())
@@ -314,17 +315,20 @@ namespace quavitra
       }
       set
       {
-        if (value == null || _caret.IsEmpty || !HasSelection && !WordAtCaretExists()) return;
+        // only what differs from the selection's font is set: the toolbar shows the font by
+        // setting its combos, which set it back here, and that must change nothing
+        Font cur = SelectionFont;
+        if (value == null || !HasSelection || cur == null) return;
+        bool face = !string.Equals(cur.Name, value.Name, StringComparison.OrdinalIgnoreCase);
+        bool size = Math.Abs(cur.SizeInPoints - value.SizeInPoints) > 0.05f;
         BeginChangeGroup();
-        SetInlineStyle("font-family", t => value.Name);
-        SetInlineStyle("font-size", t => value.SizeInPoints.ToString("0.#", CultureInfo.InvariantCulture) + "pt");
+        if (face) SetInlineStyle("font-family", t => value.Name);
+        if (size) SetInlineStyle("font-size", t => value.SizeInPoints.ToString("0.#", CultureInfo.InvariantCulture) + "pt");
         EndChangeGroup();
       }
     }
 
-    private bool WordAtCaretExists() { TextPos a, b; return WordAtCaret(out a, out b); }
-
-    private int _groupDepth, _groupUndoCount;
+    private int _groupUndoCount;
     /// <summary>Several changes that Undo takes back as one.</summary>
     private void BeginChangeGroup() { _groupUndoCount = _undo.Count; }
     private void EndChangeGroup()
