@@ -1,0 +1,107 @@
+Imports System.Windows.Forms
+Imports Access = Microsoft.Office.Interop.Access
+
+''' <summary>
+''' Generate (JOBS 16) run on the sample database through the Access stand-in: the add-in
+''' connected as Office connects it, the choices of the start dialog set as it sets them, then
+''' Processor.Start as the dialog's OK starts it.
+''' </summary>
+Public Class GenerateTests
+
+    Friend Shared Function SampleDatabase() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(dir, "samples", "AccessSample"))
+            dir = Path.GetDirectoryName(dir)
+        Loop
+        Dim copy As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "AccessSample")
+        For Each f As String In Directory.GetFiles(Path.Combine(dir, "samples", "AccessSample"), "*.txt", SearchOption.AllDirectories)
+            Dim target As String = copy & f.Substring(Path.Combine(dir, "samples", "AccessSample").Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
+        Next
+        Return copy
+    End Function
+
+    ''' <summary>Answers the message boxes the run shows, keeping their texts.</summary>
+    Private Shared Function AnswerDialogs(ByVal texts As List(Of String)) As Timer
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.Modal OrElse f.GetType().Name.Contains("MessageBox") Then
+                                       texts.Add(f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub GenerateForAnExistingHelpProjectWritesPagesIndexAndIds()
+        Dim db As String = SampleDatabase()
+        Dim root As String = Path.Combine(Path.GetDirectoryName(db), "help")
+        Directory.CreateDirectory(root)
+        Dim hhp As String = Path.Combine(root, "sample.hhp")
+        File.WriteAllText(hhp, "[OPTIONS]" & vbCrLf & "Compiled file=sample.chm" & vbCrLf & "Contents file=sample.hhc" & vbCrLf & "Index file=sample.hhk" & vbCrLf)
+        File.WriteAllText(Path.Combine(root, "sample.hhc"), "<HTML><BODY><OBJECT type=""text/site properties""></OBJECT>" & vbCrLf & "<UL>" & vbCrLf & "</UL></BODY></HTML>")
+        File.WriteAllText(Path.Combine(root, "sample.hhk"), "<HTML><BODY><UL>" & vbCrLf & "</UL></BODY></HTML>")
+
+        Dim app As New Access.Application()
+        app.OpenCurrentDatabase(db)
+        app.Visible = True
+        Dim custom As Array = New Object() {}
+        Dim addin As New Connect()
+        addin.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, New Microsoft.Office.Core.COMAddIn("zalnolor.Connect"), custom)
+
+        AppSettings.ResetParameters()
+        AppSettings.HelpProjectFile = hhp
+        AppSettings.RootFolder = root
+        AppSettings.HelpProvider = "sample.chm"
+        AppSettings.AddJavaScript = False
+        Dim shown As New List(Of String)
+        Dim answer As Timer = AnswerDialogs(shown)
+        Try
+            Call New Processor().Start(app)
+        Finally
+            answer.Stop()
+            app.Visible = False
+        End Try
+
+        Assert.Contains(shown, Function(s) s.StartsWith("Process completed"))
+        ' One page per form and report, the subform's form skipped as a sub-object.
+        Assert.True(File.Exists(Path.Combine(root, "frmCustomers_frm.htm")), String.Join(" | ", shown))
+        Assert.True(File.Exists(Path.Combine(root, "rptCustomerList_rpt.htm")))
+        Assert.False(File.Exists(Path.Combine(root, "frmOrderLines_frm.htm")))
+        Dim page As String = File.ReadAllText(Path.Combine(root, "frmCustomers_frm.htm"))
+        Assert.Contains("Customers", page)
+        Assert.Contains("images/frmCustomers_frm.png", page)
+        For Each pic As String In {"frmCustomers_frm.png", "sfrOrders.png", "tabMain_0.png", "tabMain_1.png", "rptCustomerList_rpt.png"}
+            Assert.True(File.Exists(Path.Combine(root, "images", pic)), pic)
+        Next
+        Using bmp As New Drawing.Bitmap(Path.Combine(root, "images", "frmCustomers_frm.png"))
+            Assert.True(bmp.Width > 400 AndAlso bmp.Height > 300)
+        End Using
+        Assert.Single(Directory.GetFiles(root, "frmCustomers_frm.xml", SearchOption.AllDirectories))
+        Assert.True(File.Exists(Path.Combine(root, "Forms.htm")))
+        Assert.True(File.Exists(Path.Combine(root, "Reports.htm")))
+        Assert.Contains("frmCustomers_frm.htm", File.ReadAllText(Path.Combine(root, "sample.hhc")))
+
+        ' Help context ids numbered in steps of 10, written back into the definitions.
+        Assert.Contains("IDH_frmCustomers_frm" & vbTab & "10", File.ReadAllText(Path.Combine(root, "sample_map.txt")))
+        Assert.Contains("IDH_rptCustomerList_rpt=rptCustomerList_rpt.htm", File.ReadAllText(Path.Combine(root, "sample_alias.txt")))
+        Dim definition As String = File.ReadAllText(Path.Combine(db, "Forms", "frmCustomers.txt"))
+        Assert.Contains("HelpContextId =10", definition)
+        Assert.Contains("HelpFile =""sample.chm""", definition)
+
+        ' Each keyword once: the page "Notes" and the text box captioned "Notes" share one entry.
+        Dim index As String = File.ReadAllText(Path.Combine(root, "sample.hhk"))
+        Assert.Equal(1, CountOf(index, "value=""Notes"""))
+        Assert.Equal(1, CountOf(index, "value=""Save"""))
+    End Sub
+
+    Private Shared Function CountOf(ByVal text As String, ByVal part As String) As Integer
+        Return (text.Length - text.Replace(part, "").Length) \ part.Length
+    End Function
+
+End Class
