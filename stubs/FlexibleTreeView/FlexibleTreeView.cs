@@ -243,7 +243,7 @@ namespace ARMSoft.FlexibleTreeView
 			if (_hosted.Count == 0 && !HasHostNodes()) return;
 			if (_placePending) return;
 			_placePending = true;
-			BeginInvoke((MethodInvoker)delegate { _placePending = false; EnsureLayout(); });
+			BeginInvoke((MethodInvoker)delegate { _placePending = false; if (!IsDisposed && IsHandleCreated) EnsureLayout(); });
 		}
 
 		private bool HasHostNodes()
