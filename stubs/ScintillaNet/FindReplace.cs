@@ -15,6 +15,8 @@ namespace ScintillaNet
 
         internal FindReplace(Scintilla owner) { _owner = owner; }
 
+        internal Scintilla Viewer { get { return _owner; } }
+
         public void ShowFind() { Show(false); }
         public void ShowReplace() { Show(true); }
 
@@ -115,7 +117,7 @@ namespace ScintillaNet
             {
                 _status.Text = _find.ReplaceAll(_what.Text, _with.Text, _case.Checked) + " replaced.";
             };
-            _close.Click += delegate { Hide(); };
+            _close.Click += delegate { HideAndReturn(); };
             AcceptButton = _next;
             CancelButton = _close;
             Controls.AddRange(new Control[] { l1, _what, _withLabel, _with, _case, _status, _next, _replace, _replaceAll, _close });
@@ -130,6 +132,14 @@ namespace ScintillaNet
             _status.Text = string.Empty;
         }
 
+        // Back to the text, where the user goes on.
+        private void HideAndReturn()
+        {
+            Hide();
+            if (Owner != null) Owner.Activate();
+            _find.Viewer.Focus();
+        }
+
         private void Report(bool found)
         {
             _status.Text = found ? string.Empty : "The text was not found.";
@@ -138,7 +148,7 @@ namespace ScintillaNet
         protected override void OnFormClosing(FormClosingEventArgs e)
         {
             // Closing only hides, so the next Find keeps the last search.
-            if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; Hide(); }
+            if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; HideAndReturn(); }
             base.OnFormClosing(e);
         }
     }
