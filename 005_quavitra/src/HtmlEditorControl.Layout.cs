@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Windows.Forms;
 using HtmlAgilityPack;
 
 namespace quavitra
@@ -240,7 +241,7 @@ namespace quavitra
 
     internal void EnsureLayout()
     {
-      int width = Math.Max(100, (ClientSize.Width > 0 ? ClientSize.Width : 600) - 20);
+      int width = Math.Max(100, (ClientSize.Width > 0 ? ClientSize.Width : 600) - 20 - SystemInformation.VerticalScrollBarWidth);
       if (_layoutValid && width == _layoutWidth) return;
       if (_doc == null) ParseInto("");
       if (_mg == null) _mg = Graphics.FromImage(_measureBmp);

@@ -63,6 +63,12 @@ namespace quavitra
         using (PrintDocument d = MakePrintDocument())
         {
           if (!string.IsNullOrEmpty(printer)) d.PrinterSettings.PrinterName = printer;
+          if (preview && PrinterSettings.InstalledPrinters.Count == 0)
+          {
+            // Mono's preview needs an installed printer: the pages are drawn on bitmaps instead
+            ShowOwnPreview(owner);
+            return;
+          }
           if (preview)
           {
             using (PrintPreviewDialog p = new PrintPreviewDialog { Document = d, Width = 800, Height = 600 })
@@ -81,6 +87,44 @@ namespace quavitra
       {
         MessageBox.Show(owner, ex.Message, "Print", MessageBoxButtons.OK, MessageBoxIcon.Error);
       }
+    }
+
+    /// <summary>The pages as bitmaps of a Letter sheet at 100 dpi with inch margins.</summary>
+    internal List<Bitmap> RenderPages()
+    {
+      List<Bitmap> pages = new List<Bitmap>();
+      _printText = PageText();
+      _printPos = 0;
+      do
+      {
+        Bitmap b = new Bitmap(850, 1100);
+        using (Graphics g = Graphics.FromImage(b))
+        {
+          g.Clear(Color.White);
+          PrintPageEventArgs e = new PrintPageEventArgs(g, new Rectangle(100, 100, 650, 900), new Rectangle(0, 0, 850, 1100), null);
+          PrintPage(this, e);
+          pages.Add(b);
+          if (!e.HasMorePages) break;
+        }
+      } while (pages.Count < 500);
+      return pages;
+    }
+
+    private void ShowOwnPreview(IWin32Window owner)
+    {
+      List<Bitmap> pages = RenderPages();
+      using (Form f = new Form { Text = "Print Preview", Width = 760, Height = 700, StartPosition = FormStartPosition.CenterParent })
+      {
+        FlowLayoutPanel panel = new FlowLayoutPanel { Dock = DockStyle.Fill, AutoScroll = true, BackColor = Color.Gray, FlowDirection = FlowDirection.TopDown, WrapContents = false };
+        foreach (Bitmap b in pages)
+          panel.Controls.Add(new PictureBox { Image = b, Size = new Size(595, 770), SizeMode = PictureBoxSizeMode.Zoom, Margin = new Padding(60, 10, 10, 10), BorderStyle = BorderStyle.FixedSingle });
+        Button close = new Button { Text = "Close", Dock = DockStyle.Top, DialogResult = DialogResult.Cancel };
+        f.Controls.Add(panel);
+        f.Controls.Add(close);
+        f.CancelButton = close;
+        f.ShowDialog(owner);
+      }
+      foreach (Bitmap b in pages) b.Dispose();
     }
 
     public void PageSetup()
@@ -213,7 +257,7 @@ namespace quavitra
       Controls.Add(_to); Controls.Add(_list);
       AddButton("Ignore", Answer.Ignore, 34);
       AddButton("Ignore All", Answer.IgnoreAll, 64);
-      AddButton("Change", Answer.Change, 94);
+      AcceptButton = AddButton("Change", Answer.Change, 94);
       AddButton("Change All", Answer.ChangeAll, 124);
       Button cancel = AddButton("Cancel", Answer.Cancel, 184);
       CancelButton = cancel;
