@@ -14,8 +14,10 @@ namespace ARMSoft.FlexibleTreeView
 	/// <summary>Returns true when the handler supplied pArgs.Value.</summary>
 	public delegate bool NodeControlValueGetEventHandler(FlexibleTreeView pTreeview, NodeControlValueEventArgs pArgs);
 
-	/// <summary>Raised twice per mouse action: first with IsBeforeAction true (Handled skips the
-	/// tree's own action and the second call), then with IsBeforeAction false.</summary>
+	/// <summary>MouseDown is raised twice per press: first with IsBeforeAction true (Handled skips the
+	/// tree's own action and the second call), then with IsBeforeAction false. MouseDoubleClick is
+	/// raised once, before the tree's own action (IsBeforeAction true; Handled skips the expand or
+	/// collapse).</summary>
 	public class MouseActionArgs : EventArgs
 	{
 		internal MouseActionArgs(MouseButtons button, Point location, Node node, bool before)

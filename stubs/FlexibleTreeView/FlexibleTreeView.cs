@@ -772,7 +772,9 @@ namespace ARMSoft.FlexibleTreeView
 						if (part.Control != null)
 						{
 							GraphicsState st = g.Save();
-							g.SetClip(part.Bounds);
+							Rectangle clip = part.Control is NodeExpandablePanel
+								? new Rectangle(part.Bounds.X, part.Bounds.Y, Math.Max(part.Bounds.Width, ViewWidth - part.Bounds.X), part.Bounds.Height) : part.Bounds;
+							g.SetClip(clip);
 							part.Control.Draw(n, new DrawContext(g, part.Bounds));
 							g.Restore(st);
 						}
@@ -974,7 +976,6 @@ namespace ARMSoft.FlexibleTreeView
 						if (node.Expanded && Options.Node.AutoCollapseMode == eNodeExpansionMode.Both) node.Expanded = false;
 						else if (!node.Expanded && Options.Node.AutoExpandMode == eNodeExpansionMode.Both) node.Expanded = true;
 					}
-					if (MouseDoubleClick != null) MouseDoubleClick(this, new MouseActionArgs(e.Button, e.Location, node, false));
 				}
 			}
 			base.OnMouseDoubleClick(e);

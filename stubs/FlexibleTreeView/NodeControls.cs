@@ -235,6 +235,8 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 			if (open)
 			{
 				DrawContext area = new DrawContext(c.Graphics, new Rectangle(c.Bounds.Left + Padding.Left, c.Bounds.Top + Tree.RowBaseHeight, custom.Width, custom.Height));
+				// the panel below the title spans the row, not only this column
+				c.Graphics.SetClip(area.Bounds);
 				Tree.RaisePaintCustomArea(this, node, area);
 			}
 		}
