@@ -112,10 +112,31 @@ namespace quavitra
       return f;
     }
 
+    private Dictionary<Font, Dictionary<string, float>> _widths = new Dictionary<Font, Dictionary<string, float>>();
+
+    /// <summary>Width of a run of text; words are measured once per font.</summary>
     private float Measure(string s, Font f)
     {
       if (s.Length == 0) return 0;
-      return _mg.MeasureString(s, f, 100000, Typo).Width;
+      Dictionary<string, float> d;
+      if (!_widths.TryGetValue(f, out d)) _widths[f] = d = new Dictionary<string, float>();
+      float w;
+      if (!d.TryGetValue(s, out w))
+      {
+        w = _mg.MeasureString(s, f, 100000, Typo).Width;
+        if (d.Count < 50000) d[s] = w;
+      }
+      return w;
+    }
+
+    /// <summary>The x of each character edge of a word: the characters' own widths, scaled to the word's.</summary>
+    private float[] CharEdges(string text, Font f, float width)
+    {
+      float[] x = new float[text.Length + 1];
+      for (int c = 0; c < text.Length; c++) x[c + 1] = x[c] + Measure(text[c].ToString(), f);
+      float k = x[text.Length] > 0 ? width / x[text.Length] : 1;
+      for (int c = 1; c <= text.Length; c++) x[c] *= k;
+      return x;
     }
 
     #region Styles
@@ -531,8 +552,7 @@ namespace quavitra
           if (a.Style.Sup) fy -= a.H * 0.3f;
           if (a.Style.Sub) fy += a.H * 0.2f;
           Frag fr = new Frag { Node = a.Node, Text = a.Text, Raw = a.Raw.ToArray(), Font = a.Font, Fore = a.Style.Fore, Back = a.Style.Back, X = lx, Y = fy, W = a.W, H = a.H };
-          fr.CharX = new float[a.Text.Length + 1];
-          for (int c = 1; c <= a.Text.Length; c++) fr.CharX[c] = Measure(a.Text.Substring(0, c), a.Font);
+          fr.CharX = CharEdges(a.Text, a.Font, a.W);
           _frags.Add(fr);
           for (int c = 0; c < fr.Raw.Length; c++)
             AddStop(new Stop { Node = a.Node, Offset = fr.Raw[c], X = lx + fr.CharX[Math.Min(c, a.Text.Length)], Y = y, H = lineH });
