@@ -125,3 +125,24 @@ namespace quavitra.Tests
     }
   }
 }
+namespace quavitra.Tests
+{
+  public class BlockRulesTests
+  {
+    [Fact]
+    public void ParagraphsBecomeAListAndHeadingsAndBack()
+    {
+      HtmlEditorControl c = new HtmlEditorControl { IsDesignMode = true };
+      c.LoadDocument("<html><body><p>one</p><p>two</p>three</body></html>");
+      c.FindNext("one\ntwo", true);
+      c.SelectionNumbering = true;
+      Assert.Contains("<ol><li>one</li><li>two</li></ol>three", c.GetDocumentSource());
+      c.SelectionNumbering = false;
+      Assert.Contains("<p>one</p><p>two</p>three", c.GetDocumentSource());
+      c.FindNext("three", true);
+      c.FormatBlock = "Heading 2";
+      Assert.Contains("<p>two</p><h2>three</h2>", c.GetDocumentSource());
+      Assert.Equal("Heading 2", c.FormatBlock);
+    }
+  }
+}
