@@ -22,8 +22,9 @@ namespace lorbetec
         }
 
         /// <summary>
-        /// Replaces the page's doctype declaration with docType, or puts it in front when the page
-        /// has none. An empty docType removes the declaration and the line break after it.
+        /// Replaces the page's doctype declaration with docType, or puts it in front (after an XML
+        /// declaration) when the page has none. An empty docType removes the declaration and the
+        /// line break after it.
         /// </summary>
         public static void SetDocType(ref string html, string docType)
         {
@@ -42,7 +43,8 @@ namespace lorbetec
             }
             else if (docType.Length > 0)
             {
-                html = docType + "\r\n" + html;
+                Match xml = Regex.Match(html, @"^\s*<\?xml[^>]*\?>\r?\n?");
+                html = html.Substring(0, xml.Length) + docType + "\r\n" + html.Substring(xml.Length);
             }
         }
 

@@ -46,12 +46,20 @@ namespace TidyNet
             }
 
             string inputDocType = null;
+            string xmlDeclaration = null;
             foreach (HtmlNode node in new List<HtmlNode>(doc.DocumentNode.ChildNodes))
             {
-                if (node.NodeType == HtmlNodeType.Comment &&
-                    ((HtmlCommentNode)node).Comment.StartsWith("<!DOCTYPE", StringComparison.OrdinalIgnoreCase))
+                if (node.NodeType != HtmlNodeType.Comment) continue;
+                string comment = ((HtmlCommentNode)node).Comment.Trim();
+                if (comment.StartsWith("<!DOCTYPE", StringComparison.OrdinalIgnoreCase))
                 {
-                    if (inputDocType == null) inputDocType = ((HtmlCommentNode)node).Comment.Trim();
+                    if (inputDocType == null) inputDocType = comment;
+                    node.Remove();
+                }
+                else if (comment.StartsWith("<?xml ", StringComparison.Ordinal))
+                {
+                    // The XML declaration stays, in front, for XHTML only.
+                    if (xmlDeclaration == null) xmlDeclaration = comment;
                     node.Remove();
                 }
             }
@@ -69,6 +77,11 @@ namespace TidyNet
             }
 
             HtmlWriter writer = new HtmlWriter(_options);
+            if (xmlDeclaration != null && _options.Xhtml)
+            {
+                writer.Append(xmlDeclaration);
+                writer.NewLine();
+            }
             string docType = Declaration(inputDocType);
             if (docType != null)
             {
