@@ -14,8 +14,9 @@ namespace ARMSoft.FlexibleTreeView
 	/// <summary>Returns true when the handler supplied pArgs.Value.</summary>
 	public delegate bool NodeControlValueGetEventHandler(FlexibleTreeView pTreeview, NodeControlValueEventArgs pArgs);
 
-	/// <summary>MouseDown is raised twice per press: first with IsBeforeAction true (Handled skips the
-	/// tree's own action and the second call), then with IsBeforeAction false. MouseDoubleClick is
+	/// <summary>MouseDown is raised twice per press on a node: first with IsBeforeAction true (Handled
+	/// skips the tree's own action and the second call), then with IsBeforeAction false; a press
+	/// on empty space (Node null) raises only the second call. MouseDoubleClick is
 	/// raised once, before the tree's own action (IsBeforeAction true; Handled skips the expand or
 	/// collapse).</summary>
 	public class MouseActionArgs : EventArgs

@@ -840,7 +840,7 @@ namespace ARMSoft.FlexibleTreeView
 			if (e.Y < HeaderH) { HeaderClick(e); base.OnMouseDown(e); return; }
 			Part part = HitTest(e.Location, out Node node);
 			MouseActionArgs before = new MouseActionArgs(e.Button, e.Location, node, true);
-			if (MouseDown != null) MouseDown(this, before);
+			if (MouseDown != null && node != null) MouseDown(this, before);
 			if (!before.Handled)
 			{
 				DefaultMouseAction(e, part, node);
