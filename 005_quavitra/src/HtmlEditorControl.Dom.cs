@@ -545,14 +545,17 @@ namespace quavitra
     {
       if (s.Node == null || e.Node == null) return "";
       string src = WriteSource();
-      HtmlEditorControl scratch = new HtmlEditorControl();
-      int gs = ToGlobal(s), ge = ToGlobal(e);
+      using (HtmlEditorControl scratch = new HtmlEditorControl())
+        return CopyOfRange(scratch, src, ToGlobal(s), ToGlobal(e));
+    }
+
+    private static string CopyOfRange(HtmlEditorControl scratch, string src, int gs, int ge)
+    {
       scratch.ParseInto(src);
-      TextPos ss = scratch.FromGlobal(gs), se = scratch.FromGlobal(ge);
+      TextPos se = scratch.FromGlobal(ge);
       // cut away what follows, then what precedes the range
       scratch.DeleteRange(se, scratch.LastPos());
       scratch.DeleteRange(scratch.FirstPos(), scratch.FromGlobal(gs));
-      HtmlNode body = scratch.Body;
       string html = scratch.WriteSource();
       HtmlDocument d = new HtmlDocument();
       d.LoadHtml(html);

@@ -285,7 +285,22 @@ namespace quavitra
       d.LoadHtml("<body>" + html + "</body>");
       HtmlNode b = d.DocumentNode.SelectSingleNode("//body");
       foreach (HtmlNode t in b.Descendants().Where(IsText).ToList()) SetText(t, HtmlEntity.DeEntitize(TextOf(t)));
-      List<HtmlNode> nodes = b.ChildNodes.ToList();
+      List<HtmlNode> nodes = b.ChildNodes.Where(n => !(IsText(n) && TextOf(n).Trim().Length == 0 && IsBlock(n.PreviousSibling ?? n.NextSibling))).ToList();
+      if (nodes.Count == 1 && IsBlock(nodes[0]) && !nodes[0].ChildNodes.Any(IsBlock) && nodes[0].Name != "table" && nodes[0].Name != "hr")
+        nodes = nodes[0].ChildNodes.ToList();     // one paragraph: its text goes in at the caret
+      HtmlNode block = BlockOf(_caret.Node);
+      if (nodes.Any(IsBlock) && block != null && !IsContainerBlock(block))
+      {
+        // paragraphs go between the two halves of the caret's paragraph
+        HtmlNode after = SplitTree(_caret, block);
+        HtmlNode prev = block;
+        foreach (HtmlNode n in nodes) { HtmlNode copy = n.CloneNode(true); prev.ParentNode.InsertAfter(copy, prev); prev = copy; }
+        DomChanged();
+        HtmlNode t0 = after.Descendants().FirstOrDefault(IsText);
+        if (t0 == null) { t0 = _doc.CreateTextNode(""); after.AppendChild(t0); }
+        _caret = _anchor = new TextPos(t0, 0);
+        return;
+      }
       HtmlNode right = SplitText(_caret.Node, _caret.Offset);
       HtmlNode last = null;
       foreach (HtmlNode n in nodes)
@@ -518,6 +533,17 @@ namespace quavitra
     }
 
     protected override void OnPaint(PaintEventArgs e)
+    {
+      try { PaintPage(e); }
+      catch (Exception ex)
+      {
+        // a page the plain layout cannot take must not stop the program at every repaint
+        e.Graphics.ResetTransform();
+        e.Graphics.DrawString("The page cannot be shown: " + ex.Message, Font, Brushes.Red, 10, 10);
+      }
+    }
+
+    private void PaintPage(PaintEventArgs e)
     {
       EnsureLayout();
       Graphics g = e.Graphics;

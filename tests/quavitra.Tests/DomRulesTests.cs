@@ -84,6 +84,19 @@ namespace quavitra.Tests
     }
 
     [Fact]
+    public void CutAndPasteKeepTheFormat()
+    {
+      HtmlEditorControl c = Page("<p>ab<b>cd</b>ef</p>");
+      c.FindNext("bc", true);
+      c.Cut();
+      Assert.Equal("<p>a<b>d</b>ef</p>", Body(c));
+      c.FindNext("f", true);
+      c.SelectGlobal(c.ToGlobal(c.SelEnd), c.ToGlobal(c.SelEnd));
+      c.Paste();
+      Assert.Equal("<p>a<b>d</b>efb<b>c</b></p>", Body(c));
+    }
+
+    [Fact]
     public void InsertColumnIntoARowWithAColspan()
     {
       HtmlEditorControl c = Page("<table><tr><td>a</td><td>b</td></tr><tr><td colspan=\"2\">w</td></tr></table>");
