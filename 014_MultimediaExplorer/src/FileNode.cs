@@ -75,7 +75,7 @@ namespace MultimediaExplorer
 		{
 			Node lNode = null;
 			// This check ignores case, unlike the one in the initial listing.
-			if (Path.GetExtension(pFilePath).ToLower() == ".tmp")
+			if (System.IO.Path.GetExtension(pFilePath).ToLower() == ".tmp")
 				return;
 			
 			if (File.Exists(pFilePath))
@@ -121,7 +121,7 @@ namespace MultimediaExplorer
 		
 		private void watcher_Renamed(object sender, RenamedEventArgs e)
 		{
-			string[] lNames = e.Name.Split(Path.DirectorySeparatorChar);
+			string[] lNames = e.Name.Split(System.IO.Path.DirectorySeparatorChar);
 			
 			FileNode lNode = FindObjectNode(e.OldName);
 			if (lNode != null)
@@ -143,7 +143,7 @@ namespace MultimediaExplorer
 		#region Search
 		private FileNode FindObjectNode(string pObjectFilePath)
 		{
-			string[] lSearchObjects = pObjectFilePath.Split(Path.DirectorySeparatorChar);
+			string[] lSearchObjects = pObjectFilePath.Split(System.IO.Path.DirectorySeparatorChar);
 			
 			return FindObjectNodeCore(lSearchObjects);
 		}
@@ -153,7 +153,7 @@ namespace MultimediaExplorer
 		/// </summary>
 		private FileNode FindObjectParentNode(string pObjectFilePath)
 		{
-			System.Collections.Generic.List<string> lSearchObjects = new System.Collections.Generic.List<string>(pObjectFilePath.Split(Path.DirectorySeparatorChar));
+			System.Collections.Generic.List<string> lSearchObjects = new System.Collections.Generic.List<string>(pObjectFilePath.Split(System.IO.Path.DirectorySeparatorChar));
 			if (lSearchObjects.Count==1)
 				return this;
 			

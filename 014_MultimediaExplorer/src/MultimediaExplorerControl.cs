@@ -164,6 +164,7 @@ namespace MultimediaExplorer
                 // checks in the context menu rely on it being Root.Nodes[0].
                 root = (FileNode) CreateNode(_rootFolder, ftvProjectFolder.Root, Properties.Resources.folder_open);
                 root.ObjectType = eDiskObjectType.Folder;
+                root.ChangeDate = Directory.GetLastWriteTime(_rootFolder);
                 DiskManager.FillFiles(this, root, _rootFolder);
             }
 
@@ -501,6 +502,9 @@ namespace MultimediaExplorer
 
             if (File.Exists(imageFilename))
             {
+                // libgdiplus (Mono) reads the EXIF tags only from a named file, which it does not keep open
+                if (Type.GetType("Mono.Runtime") != null)
+                    return System.Drawing.Image.FromFile(imageFilename);
                 using (FileStream stream = new FileStream(imageFilename, FileMode.Open))
                 {
                     img = System.Drawing.Image.FromStream(stream);
@@ -1531,6 +1535,9 @@ namespace MultimediaExplorer
                     appPath = cmdString;
                 }
             }
+            // A Unix desktop has no HKEY_CLASSES_ROOT: there xdg-open finds the program for the file type
+            if (appPath.Length == 0 && Environment.OSVersion.Platform == PlatformID.Unix)
+                appPath = "xdg-open \"%1\"";
             return appPath;
         }
 
