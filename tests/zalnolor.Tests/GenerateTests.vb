@@ -23,12 +23,22 @@ Public Class GenerateTests
     End Function
 
     ''' <summary>Answers the message boxes the run shows, keeping their texts.</summary>
+    ''' <summary>The text a dialog shows: its controls' texts and (a message box draws its
+    ''' message itself) the strings it holds.</summary>
+    Friend Shared Function DialogText(ByVal f As Form) As String
+        Dim parts As New List(Of String)(f.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+        For Each fi In f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            If fi.FieldType Is GetType(String) Then parts.Add(CStr(fi.GetValue(f)))
+        Next
+        Return String.Join(" ", parts)
+    End Function
+
     Private Shared Function AnswerDialogs(ByVal texts As List(Of String)) As Timer
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                    If f.Modal OrElse f.GetType().Name.Contains("MessageBox") Then
-                                       texts.Add(f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                       texts.Add(f.Text & ": " & DialogText(f))
                                        f.Close()
                                    End If
                                Next
