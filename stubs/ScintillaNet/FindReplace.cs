@@ -214,7 +214,7 @@ namespace ScintillaNet
                     string line = _lines[_next].Length == 0 ? " " : _lines[_next].Replace("\t", "    ");
                     SizeF size = e.Graphics.MeasureString(line, font, area.Width);
                     if (y + size.Height > area.Bottom && y > area.Top) break;
-                    e.Graphics.DrawString(line, font, Brushes.Black, new RectangleF(area.Left, y, area.Width, size.Height));
+                    e.Graphics.DrawString(line, font, Brushes.Black, new RectangleF(area.Left, y, area.Width, area.Bottom - y));
                     y += size.Height;
                     _next++;
                 }
