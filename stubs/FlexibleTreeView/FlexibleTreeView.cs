@@ -221,6 +221,7 @@ namespace ARMSoft.FlexibleTreeView
 			if (_focused != null && inside(_focused)) _focused = null;
 			if (_hot != null && inside(_hot)) _hot = null;
 			if (_editNode != null && inside(_editNode)) EndEdit(false);
+			_customSizes.Remove(node);
 			if (removeFromSource) DataBinding.PushRemoval(node);
 		}
 
@@ -229,6 +230,12 @@ namespace ARMSoft.FlexibleTreeView
 		internal void OnHostedControlChanged(Control old)
 		{
 			if (old != null && old.Parent == this) { Controls.Remove(old); _hosted.Remove(old); }
+		}
+
+		internal void OnNodeChanged(Node node)
+		{
+			_customSizes.Remove(node);
+			OnNodesChanged();
 		}
 
 		internal void OnNodesChanged()
@@ -430,7 +437,6 @@ namespace ARMSoft.FlexibleTreeView
 		{
 			if (!_layoutDirty) return;
 			_layoutDirty = false;
-			_customSizes.Clear();
 			BuildColumnBoxes();
 			_rows.Clear();
 			_rowOf.Clear();
@@ -825,7 +831,7 @@ namespace ARMSoft.FlexibleTreeView
 			if (IsHandleCreated) PlaceHostedControlsSoon();
 		}
 
-		protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); OnNodesChanged(); }
+		protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); _customSizes.Clear(); OnNodesChanged(); }
 		protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); Invalidate(); }
 		protected override void OnLostFocus(EventArgs e) { base.OnLostFocus(e); Invalidate(); }
 		protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); _layoutDirty = true; }

@@ -180,30 +180,30 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 		public bool Bold { get; set; }
 	}
 
-	/// <summary>Shows the node's Text as a title; nodes whose MeasureNodeControlCustomArea gives a
-	/// size get a small toggle after the title that opens a panel below it, painted by
-	/// PaintNodeControlCustomArea.</summary>
+	/// <summary>Shows the node's Text as a title; a node whose MeasureNodeControlCustomArea gives a
+	/// size shows that area below the title, painted by PaintNodeControlCustomArea, and a small
+	/// toggle after the title that folds it away and back.</summary>
 	public class NodeExpandablePanel : NodeControl
 	{
 		internal const int GlyphSize = 9;
-		private readonly HashSet<Node> _expanded = new HashSet<Node>();
+		private readonly HashSet<Node> _folded = new HashSet<Node>();
 
 		public TitleStyle ExpandedTitleStyle { get; } = new TitleStyle();
 
 		internal override bool IsTextual { get { return true; } }
 
-		internal bool IsPanelExpanded(Node node) { return _expanded.Contains(node); }
+		internal bool IsPanelExpanded(Node node) { return !_folded.Contains(node); }
 
 		internal void TogglePanel(Node node)
 		{
-			if (!_expanded.Remove(node)) _expanded.Add(node);
+			if (!_folded.Remove(node)) _folded.Add(node);
 			if (Tree != null) Tree.OnNodesChanged();
 		}
 
 		internal Font TitleFont(Node node)
 		{
 			Font f = GetFont(node, null);
-			return IsPanelExpanded(node) && ExpandedTitleStyle.Bold ? Tree.GetBoldFont(f) : f;
+			return IsPanelExpanded(node) && ExpandedTitleStyle.Bold && !Tree.GetCustomAreaSize(this, node).IsEmpty ? Tree.GetBoldFont(f) : f;
 		}
 
 		internal override int MeasureWidth(Node node, Graphics g)

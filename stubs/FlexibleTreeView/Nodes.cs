@@ -213,7 +213,7 @@ namespace ARMSoft.FlexibleTreeView.Nodes
 		internal void Changed()
 		{
 			FlexibleTreeView t = Treeview;
-			if (t != null) t.OnNodesChanged();
+			if (t != null) t.OnNodeChanged(this);
 		}
 
 		internal void SetExpandedSilently(bool value) { _expanded = value; }
