@@ -395,8 +395,8 @@ Public Class AddinStartForm
             End If
             sFile = System.IO.Path.Combine(sConfigFolder, "jsopenframe.txt")
             If (Not File.Exists(sFile)) Then
-                If (File.Exists(System.IO.Path.Combine(Utils.HelpEditorPath, "jsopenframe.txt"))) Then
-                    File.Copy(System.IO.Path.Combine(Utils.HelpEditorPath, "jsopenframe.txt"), sFile)
+                If (File.Exists(System.IO.Path.Combine(Utils.HelpEditorFolder, "jsopenframe.txt"))) Then
+                    File.Copy(System.IO.Path.Combine(Utils.HelpEditorFolder, "jsopenframe.txt"), sFile)
                 ElseIf (File.Exists(System.IO.Path.Combine(Utils.Hgaddin2Path, "jsopenframe.txt"))) Then
                     File.Copy(System.IO.Path.Combine(Utils.Hgaddin2Path, "jsopenframe.txt"), sFile)
                 End If
