@@ -16,8 +16,9 @@ namespace MultimediaExplorer
 		{
 			string full = Path.GetFullPath(path).TrimEnd(Path.DirectorySeparatorChar);
 			bool isFolder = Directory.Exists(full);
+			// Nothing there, nothing to do: PasteFile asks this for the free "Copy of" name too.
 			if (!isFolder && !File.Exists(full))
-				throw new FileNotFoundException("Nothing to move to the trash.", full);
+				return;
 
 			string dataHome = Environment.GetEnvironmentVariable("XDG_DATA_HOME");
 			if (string.IsNullOrEmpty(dataHome))
