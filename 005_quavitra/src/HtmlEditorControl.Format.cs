@@ -592,17 +592,42 @@ namespace quavitra
       {
         HtmlNode clone = SplitTree(_caret, b);
         b.ParentNode.InsertAfter(el, b);
-        if (IsEmptyElement(b) && !b.Descendants().Any(d => d.Name == "img")) b.Remove();
+        if (IsEmptyElement(b)) b.Remove();
+        if (IsEmptyElement(clone))
+        {
+          // nothing stood after the caret: no empty copy of the paragraph stays behind, unless
+          // the page would end in the new element (a place to type after it)
+          HtmlNode next = clone.NextSibling;
+          while (next != null && IsText(next) && TextOf(next).Trim().Length == 0) next = next.NextSibling;
+          if (next != null) { clone.Remove(); clone = null; }
+          else if (clone.Name.Length == 2 && clone.Name[0] == 'h') clone.Name = "p";
+        }
         DomChanged();
         Normalize();
-        right = clone.Descendants().FirstOrDefault(IsText);
-        if (right == null) { right = _doc.CreateTextNode(""); clone.AppendChild(right); }
+        if (clone == null)
+        {
+          right = Texts.FirstOrDefault(t => IsAfter(t, el)) ?? LastPos().Node;
+        }
+        else
+        {
+          right = clone.Descendants().FirstOrDefault(IsText);
+          if (right == null) { right = _doc.CreateTextNode(""); clone.AppendChild(right); }
+        }
       }
       else
         right = InsertNodeAt(_caret, el);
       DomChanged();
       _anchor = _caret = new TextPos(right, 0);
       EndChange();
+    }
+
+    /// <summary>True when text node t comes after element el in document order (and outside it).</summary>
+    private bool IsAfter(HtmlNode t, HtmlNode el)
+    {
+      if (IsAncestor(el, t)) return false;
+      HtmlNode common = CommonAncestor(t, el);
+      HtmlNode a = ChildOn(common, el), b = ChildOn(common, t);
+      return common.ChildNodes.IndexOf(b) > common.ChildNodes.IndexOf(a);
     }
 
     public void InsertBreak()

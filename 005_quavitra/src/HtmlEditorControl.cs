@@ -727,6 +727,11 @@ namespace quavitra
         case Keys.PageDown: for (int i = 0; i < 20; i++) _caret = LineStop(1); MoveCaret(_caret, shift); break;
         case Keys.Home: MoveCaret(e.Control ? FirstPos() : LineEdge(false), shift); break;
         case Keys.End: MoveCaret(e.Control ? LastPos() : LineEdge(true), shift); break;
+        case Keys.Tab:
+          if (!_designMode) return;
+          if (GetCellElement(true) != null) MoveCaret(NextCell(shift ? -1 : 1), false);
+          else TypeText("\u00a0\u00a0\u00a0\u00a0");
+          break;
         case Keys.Delete: if (_designMode) DeleteForward(); break;
         case Keys.Back: if (_designMode) Backspace(); break;
         case Keys.Enter: if (_designMode) { if (shift) InsertBreak(); else PressEnter(); } break;
@@ -760,7 +765,8 @@ namespace quavitra
       if (e.Handled || !_designMode) return;
       if (e.KeyChar < ' ' && e.KeyChar != '\t') return;
       if (_caret.IsEmpty) return;
-      TypeText(e.KeyChar == '\t' ? "\u00a0\u00a0\u00a0\u00a0" : e.KeyChar.ToString());
+      if (e.KeyChar == '\t') return;
+      TypeText(e.KeyChar.ToString());
       ScrollToCaret();
       e.Handled = true;
     }
@@ -794,6 +800,24 @@ namespace quavitra
         return _caret;
       }
       return dir < 0 ? SelStart : SelEnd;
+    }
+
+    /// <summary>The start of the next (dir 1) or previous (-1) cell of the table, the caret itself at its ends.</summary>
+    private TextPos NextCell(int dir)
+    {
+      HtmlNode cell = GetCellElement(true);
+      List<HtmlNode> l = Texts;
+      for (int i = IndexOf(_caret.Node) + dir; i >= 0 && i < l.Count; i += dir)
+      {
+        HtmlNode c = CellOf(l[i]);
+        if (c == null || Ancestor(c, "table") != Ancestor(cell, "table")) break;
+        if (c != cell)
+        {
+          HtmlNode first = l.First(t => CellOf(t) == c);
+          return new TextPos(first, 0);
+        }
+      }
+      return _caret;
     }
 
     private TextPos LineStop(int dir)
