@@ -82,7 +82,7 @@ namespace OfficePickers.ColorPicker
         {
             base.OnPaint(e);
             // The colour box below the image.
-            Rectangle r = ButtonBounds;
+            Rectangle r = new Rectangle(0, 0, Width - DropDownButtonWidth, Height);
             using (var b = new SolidBrush(_color))
                 e.Graphics.FillRectangle(b, r.Left + 3, r.Bottom - 6, Math.Max(r.Width - 6, 4), 4);
         }
