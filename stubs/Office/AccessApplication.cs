@@ -31,7 +31,7 @@ namespace Microsoft.Office.Interop.Access
             DoCmd = new DoCmd(this);
             Forms = new Forms(this);
             Reports = new Reports(this);
-            CommandBars = new CommandBars(_main.Menu);
+            CommandBars = new CommandBars(_main.MenuBar);
         }
 
         internal OfficeHost.MainWindow MainWindow { get { return _main; } }

@@ -36,7 +36,7 @@ namespace OfficeHost
                 surface = new OPrtPrevPage { Dock = DockStyle.Fill, BackColor = Color.White };
                 Controls.Add(surface);
             }
-            Size size = Layout(doc, surface);
+            Size size = LayOut(doc, surface);
             ClientSize = size;
             Holder = this;
             FormClosed += (s, e) => { if (_doc.Window == this) _doc.Close(Access.AcCloseSave.acSaveNo); };
@@ -44,7 +44,7 @@ namespace OfficeHost
 
         /// <summary>Lays out an object's record selector and sections in a container and returns the
         /// size they take, in pixels.</summary>
-        internal static Size Layout(Access.AccessDocument doc, Control container)
+        internal static Size LayOut(Access.AccessDocument doc, Control container)
         {
             bool bars = doc.CurrentView != 1 && doc.CurrentView != 2;   // print preview: section bars
             int barHeight = SystemInformation.HorizontalScrollBarHeight + 1;
@@ -125,7 +125,7 @@ namespace OfficeHost
             if (sub != null && sub.SourceObject.Length > 0 && !sub.SourceObject.Contains("."))
             {
                 Access.AccessDocument inner = sub is Access.SubReport ? (Access.AccessDocument)sub.Report : sub.Form;
-                Layout(inner, view);
+                LayOut(inner, view);
                 inner.Holder = view;
             }
         }

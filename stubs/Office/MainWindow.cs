@@ -15,7 +15,7 @@ namespace OfficeHost
         private readonly ListBox _objects = new ListBox();
         private int _cascade;
 
-        public readonly MenuStrip Menu = new MenuStrip();
+        public readonly MenuStrip MenuBar = new MenuStrip();
 
         public MainWindow(Access.Application app)
         {
@@ -34,15 +34,15 @@ namespace OfficeHost
             var tools = new ToolStripMenuItem("&Tools") { Tag = 30007 };
             tools.DropDownItems.Add("&Close All Objects", null, (s, e) => CloseAll());
             var window = new ToolStripMenuItem("&Window") { Tag = 30009 };
-            Menu.Items.AddRange(new ToolStripItem[] { file, tools, window });
-            Menu.MdiWindowListItem = window;
-            MainMenuStrip = Menu;
+            MenuBar.Items.AddRange(new ToolStripItem[] { file, tools, window });
+            MenuBar.MdiWindowListItem = window;
+            MainMenuStrip = MenuBar;
 
             _objects.Dock = DockStyle.Left;
             _objects.Width = 200;
             _objects.DoubleClick += (s, e) => OpenSelected();
             Controls.Add(_objects);
-            Controls.Add(Menu);
+            Controls.Add(MenuBar);
         }
 
         /// <summary>Fills the object list and the title from the current database.</summary>
