@@ -125,7 +125,7 @@ Public Class Processor
                 ' The template help.htm is copied only when JavaScript is enabled and the root
                 ' folder has none, so an existing copy is never replaced.
                 If Not File.Exists(sHelpHtmFile) Then
-                    Dim sHelpEditor As String = Path.Combine(hgaddin2.Utils.HelpEditorPath, "projectfolder")
+                    Dim sHelpEditor As String = Path.Combine(hgaddin2.Utils.HelpEditorFolder, "projectfolder")
                     Dim sTemplateHelpHtmFile As String = Path.Combine(sHelpEditor, "help.htm")
                     If File.Exists(sTemplateHelpHtmFile) Then
                         File.Copy(sTemplateHelpHtmFile, sHelpHtmFile)
