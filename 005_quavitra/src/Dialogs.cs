@@ -124,6 +124,7 @@ namespace quavitra
       _close.SetBounds(305, 98, 85, 25);
       Controls.AddRange(new Control[] { _find, _replaceLabel, _replace, _case, _findNext, _replaceOne, _replaceAll, _close });
       AcceptButton = _findNext;
+      CancelButton = _close;
       _findNext.Click += delegate { if (!_editor.FindNext(_find.Text, _case.Checked)) NotFound(); };
       _replaceOne.Click += delegate { if (!_editor.ReplaceSelection(_find.Text, _replace.Text, _case.Checked)) NotFound(); };
       _replaceAll.Click += delegate
