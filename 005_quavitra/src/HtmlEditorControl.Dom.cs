@@ -410,9 +410,12 @@ namespace quavitra
         bool nextSpace = off < s.Length && char.IsWhiteSpace(s[off]);
         if (prevSpace || nextSpace || off == s.Length) text = "\u00a0";
       }
-      else if (off > 0 && s[off - 1] == '\u00a0' && (off < 2 || !char.IsWhiteSpace(s[off - 2])))
+      else if (off > 0 && s[off - 1] == '\u00a0')
       {
-        s = s.Substring(0, off - 1) + " " + s.Substring(off);
+        // the first of the spaces typed before a word may break the line again
+        int k = off - 1;
+        while (k > 0 && s[k - 1] == '\u00a0') k--;
+        if (k > 0 && !char.IsWhiteSpace(s[k - 1])) s = s.Substring(0, k) + " " + s.Substring(k + 1);
       }
       SetText(p.Node, s.Substring(0, off) + text + s.Substring(off));
       DomChanged();
@@ -492,6 +495,12 @@ namespace quavitra
     {
       HtmlNode block = BlockOf(p.Node);
       if (block == null) return p;
+      if (block.Name == "li" && IsEmptyElement(block) && block.ParentNode != null)
+      {
+        // Enter on an empty list item ends the list
+        LiftOutOfList(block);
+        return p;
+      }
       if (block.Name == "body" || block.Name == "td" || block.Name == "th" || block.Name == "caption"
           || block.Name == "blockquote" || block.Name == "div" && block.ChildNodes.Any(IsBlock))
       {

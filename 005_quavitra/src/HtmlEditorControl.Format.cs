@@ -432,17 +432,7 @@ namespace quavitra
           HtmlNode list = items[0].ParentNode;
           if (list.Name != listTag && items.All(i => i.ParentNode == list)) { list.Name = listTag; return; }
           // out of the list: each selected item becomes a paragraph, the list is split around them
-          foreach (HtmlNode li in items)
-          {
-            HtmlNode l = li.ParentNode;
-            HtmlNode after = l.CloneNode(false);
-            for (HtmlNode x = li.NextSibling; x != null; ) { HtmlNode nx = x.NextSibling; x.Remove(); after.AppendChild(x); x = nx; }
-            li.Remove();
-            li.Name = "p";
-            l.ParentNode.InsertAfter(li, l);
-            if (after.ChildNodes.Any(c => c.Name == "li")) l.ParentNode.InsertAfter(after, li);
-            if (!l.ChildNodes.Any(c => c.Name == "li")) l.Remove();
-          }
+          foreach (HtmlNode li in items) LiftOutOfList(li);
           return;
         }
         List<HtmlNode> blocks = SelectedBlocks(true);
@@ -456,6 +446,20 @@ namespace quavitra
           else { HtmlNode li = _doc.CreateElement("li"); li.AppendChild(b); newList.AppendChild(li); }
         }
       });
+    }
+
+    /// <summary>A list item becomes a paragraph after its list; the items after it go into a second list.</summary>
+    internal void LiftOutOfList(HtmlNode li)
+    {
+      HtmlNode l = li.ParentNode;
+      HtmlNode after = l.CloneNode(false);
+      for (HtmlNode x = li.NextSibling; x != null; ) { HtmlNode nx = x.NextSibling; x.Remove(); after.AppendChild(x); x = nx; }
+      li.Remove();
+      li.Name = "p";
+      l.ParentNode.InsertAfter(li, l);
+      if (after.ChildNodes.Any(c => c.Name == "li")) l.ParentNode.InsertAfter(after, li);
+      if (!l.ChildNodes.Any(c => c.Name == "li")) l.Remove();
+      DomChanged();
     }
 
     private void ChangeIndent(int px)
