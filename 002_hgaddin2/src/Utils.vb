@@ -117,6 +117,8 @@ Public NotInheritable Class Utils
     Public Shared Sub OpenFolder(ByVal dir As String)
         Dim info As New ProcessStartInfo(dir)
         info.UseShellExecute = True
+        ' Mono's shell cannot open a folder: on Unix the desktop's opener (xdg-open) does.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then info = New ProcessStartInfo("xdg-open", """" & dir & """")
         Process.Start(info)
     End Sub
 
