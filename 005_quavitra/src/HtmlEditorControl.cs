@@ -96,9 +96,23 @@ namespace quavitra
       {
         string p = path;
         if (p.StartsWith("file:///")) p = Uri.UnescapeDataString(p.Substring(8));
-        HtmlDocument d = new HtmlDocument();
-        d.Load(p, true);
-        html = d.DocumentNode.OuterHtml;
+        string ext = Path.GetExtension(p).ToLowerInvariant();
+        if (".png .jpg .jpeg .gif .bmp .ico .tif .tiff".Split(' ').Contains(ext))
+          html = "<html><body><img src=\"" + Encode(Path.GetFileName(p)) + "\"></body></html>";   // a browser shows a picture file as the picture
+        else if (".htm .html .xhtml .hta .shtml .asp .aspx .php".Split(' ').Contains(ext) || ext.Length == 0)
+        {
+          HtmlDocument d = new HtmlDocument();
+          d.Load(p, true);
+          html = d.DocumentNode.OuterHtml;
+        }
+        else
+        {
+          byte[] head = new byte[Math.Min(8192, new FileInfo(p).Length)];
+          using (FileStream fs = File.OpenRead(p)) fs.Read(head, 0, head.Length);
+          html = Array.IndexOf(head, (byte)0) >= 0
+            ? "<html><body><p>" + Encode(Path.GetFileName(p)) + " (" + new FileInfo(p).Length + " bytes)</p></body></html>"
+            : "<html><body><pre>" + Encode(File.ReadAllText(p)) + "</pre></body></html>";
+        }
         FileName = p;
       }
       catch (Exception ex)
