@@ -161,6 +161,7 @@ namespace ScintillaNet
             if (SelectionStart == _lastSelStart && SelectionLength == _lastSelLength) return;
             _lastSelStart = SelectionStart;
             _lastSelLength = SelectionLength;
+            UndoRedo.CaretMoved(SelectionStart);
             if (navigate) DocumentNavigation.CaretMoved(SelectionStart);
             EventHandler h = SelectionChanged;
             if (h != null) h(this, EventArgs.Empty);
@@ -294,6 +295,8 @@ namespace ScintillaNet
         private readonly Stack<KeyValuePair<string, int>> _undo = new Stack<KeyValuePair<string, int>>();
         private readonly Stack<KeyValuePair<string, int>> _redo = new Stack<KeyValuePair<string, int>>();
         private KeyValuePair<string, int> _current = new KeyValuePair<string, int>(string.Empty, 0);
+        private bool _typing;
+        private int _typedAt;
 
         internal UndoRedo(Scintilla owner) { _owner = owner; }
 
@@ -302,6 +305,7 @@ namespace ScintillaNet
 
         internal void Reset()
         {
+            _typing = false;
             _undo.Clear();
             _redo.Clear();
             Snapshot();
@@ -311,20 +315,35 @@ namespace ScintillaNet
 
         internal void Record()
         {
+            _typing = false;
             _undo.Push(_current);
             _redo.Clear();
         }
 
-        // The user typed, cut, pasted or deleted: the state before is kept.
+        // The user typed, cut, pasted or deleted: the state before is kept. Characters typed one
+        // after another make one step.
         internal void Changed()
         {
-            Record();
+            string before = _current.Key, text = _owner.Text;
+            int at = 0;
+            while (at < before.Length && at < text.Length && before[at] == text[at]) at++;
+            bool typed = text.Length == before.Length + 1
+                && string.CompareOrdinal(text, at + 1, before, at, before.Length - at) == 0;
+            if (!(typed && _typing && at == _typedAt + 1)) Record();
+            _typing = typed;
+            _typedAt = at;
             Snapshot();
+        }
+
+        internal void CaretMoved(int pos)
+        {
+            if (pos != _typedAt && pos != _typedAt + 1) _typing = false;
         }
 
         public void Undo()
         {
             if (_undo.Count == 0 || _owner.ReadOnly) return;
+            _typing = false;
             _redo.Push(_current);
             _current = _undo.Pop();
             _owner.ApplyEdit(_current.Key, _current.Value, false);
@@ -333,6 +352,7 @@ namespace ScintillaNet
         public void Redo()
         {
             if (_redo.Count == 0 || _owner.ReadOnly) return;
+            _typing = false;
             _undo.Push(_current);
             _current = _redo.Pop();
             _owner.ApplyEdit(_current.Key, _current.Value, false);
