@@ -127,6 +127,40 @@ namespace HtmlEditor.Tests
         }
 
         [Fact]
+        public void ViewFoldWrapNavigateAndPreview()
+        {
+            Editor editor = Open(NewPage("<table>\n<tr>\n<td>a</td>\n</tr>\n</table>"));
+            Click(editor, "MenuItemViewCode_Click");
+            Scintilla code = Code(editor);
+            string source = code.Text;
+            Click(editor, "MenuItemViewFoldAll_Click");
+            Assert.Equal(source, code.Text);
+            int lines = source.Split('\n').Length;
+            Assert.True(((TextBoxBase)code).Lines.Length < lines);
+            Assert.True(code.ReadOnly);
+            Click(editor, "MenuItemViewUnfoldAll_Click");
+            Assert.Equal(lines, ((TextBoxBase)code).Lines.Length);
+
+            Click(editor, "MenuItemViewWordWrap_Click");
+            Assert.Equal(WrapMode.Word, code.LineWrap.Mode);
+
+            code.SelectionStart = source.IndexOf("<td>");
+            code.SelectionLength = 0;
+            typeof(Scintilla).GetMethod("OnKeyUp", Any).Invoke(code, new object[] { new KeyEventArgs(Keys.Down) });
+            Click(editor, "MenuItemViewNavigateBackward_Click");
+            Assert.Equal(0, code.SelectionStart);
+            Click(editor, "MenuItemViewNavigateForvard_Click");
+            Assert.Equal(source.IndexOf("<td>"), code.SelectionStart);
+
+            code.Text = source.Replace(">a<", ">b<");
+            Click(editor, "MenuItemViewDesign_Click");
+            Click(editor, "MenuItemViewPreview_Click");
+            Assert.False(Design(editor).IsDesignMode);
+            Assert.Contains(">b<", Design(editor).GetDocumentSource());
+            Close(editor);
+        }
+
+        [Fact]
         public void UndoRestoresInDesignAndInCode()
         {
             Editor editor = Open(NewPage("<p>Hello</p>"));
