@@ -150,3 +150,70 @@ namespace quavitra
     }
   }
 }
+
+namespace quavitra
+{
+  /// <summary>The picture's file, alternate text, size, border and alignment.</summary>
+  internal class PictureDialog : Form
+  {
+    public class Picture { public string Source = "", Alt = "", Width = "", Height = "", Border = "", Align = ""; }
+
+    private TextBox _src = new TextBox(), _alt = new TextBox(), _w = new TextBox(), _h = new TextBox(), _border = new TextBox();
+    private ComboBox _align = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
+
+    private PictureDialog(Picture p, string folder)
+    {
+      Text = "Picture";
+      FormBorderStyle = FormBorderStyle.FixedDialog;
+      MinimizeBox = MaximizeBox = false;
+      StartPosition = FormStartPosition.CenterParent;
+      ClientSize = new Size(420, 230);
+      int y = 12;
+      Row("Picture source:", _src, ref y, 222);
+      Button browse = new Button { Text = "Browse...", Location = new Point(335, 10), Width = 75 };
+      browse.Click += delegate
+      {
+        using (OpenFileDialog d = new OpenFileDialog())
+        {
+          d.Title = "Insert Picture";
+          d.Filter = "Pictures (*.gif;*.jpg;*.jpeg;*.png;*.bmp)|*.gif;*.jpg;*.jpeg;*.png;*.bmp|All files (*.*)|*.*";
+          if (folder != null && System.IO.Directory.Exists(folder)) d.InitialDirectory = folder;
+          if (d.ShowDialog(this) == DialogResult.OK) _src.Text = d.FileName;
+        }
+      };
+      Row("Alternate text:", _alt, ref y, 300);
+      Row("Width:", _w, ref y, 60);
+      Row("Height:", _h, ref y, 60);
+      Row("Border:", _border, ref y, 60);
+      _align.Items.AddRange(new object[] { "", "left", "right", "top", "middle", "bottom" });
+      Row("Alignment:", _align, ref y, 100);
+      _src.Text = p.Source; _alt.Text = p.Alt; _w.Text = p.Width; _h.Text = p.Height; _border.Text = p.Border;
+      _align.SelectedItem = _align.Items.Contains(p.Align.ToLowerInvariant()) ? p.Align.ToLowerInvariant() : "";
+      Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Location = new Point(254, 195) };
+      Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Location = new Point(335, 195) };
+      Controls.Add(ok); Controls.Add(cancel); Controls.Add(browse);
+      AcceptButton = ok; CancelButton = cancel;
+    }
+
+    private void Row(string label, Control c, ref int y, int width)
+    {
+      Controls.Add(new Label { Text = label, Location = new Point(10, y + 3), AutoSize = true });
+      c.Location = new Point(105, y);
+      c.Width = width;
+      Controls.Add(c);
+      y += 30;
+    }
+
+    /// <summary>Shows the dialog; true on OK, with the picture's fields filled in.</summary>
+    public static bool Edit(IWin32Window owner, Picture p, string folder)
+    {
+      using (PictureDialog d = new PictureDialog(p, folder))
+      {
+        if (d.ShowDialog(owner) != DialogResult.OK) return false;
+        p.Source = d._src.Text.Trim(); p.Alt = d._alt.Text; p.Width = d._w.Text.Trim(); p.Height = d._h.Text.Trim();
+        p.Border = d._border.Text.Trim(); p.Align = (string)d._align.SelectedItem ?? "";
+        return true;
+      }
+    }
+  }
+}

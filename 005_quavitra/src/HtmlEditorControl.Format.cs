@@ -646,26 +646,44 @@ namespace quavitra
       InsertElementAtCaret(_doc.CreateElement("hr"), true);
     }
 
-    /// <summary>Inserts a picture; with showDialog the user picks the file. The path is made relative to the page.</summary>
+    /// <summary>
+    /// Inserts a picture, or with a picture picked changes its properties; with showDialog the
+    /// user picks the file and properties. The path is made relative to the page.
+    /// </summary>
     public void InsertImage(bool showDialog, string fileName)
     {
       if (_caret.IsEmpty) return;
-      string path = fileName;
-      if (showDialog)
+      HtmlNode img = _selectedElement != null && _selectedElement.Name == "img" ? _selectedElement : null;
+      PictureDialog.Picture pic = new PictureDialog.Picture { Source = fileName ?? "" };
+      if (img != null)
       {
-        using (OpenFileDialog d = new OpenFileDialog())
-        {
-          d.Title = "Insert Picture";
-          d.Filter = "Pictures (*.gif;*.jpg;*.jpeg;*.png;*.bmp)|*.gif;*.jpg;*.jpeg;*.png;*.bmp|All files (*.*)|*.*";
-          if (d.ShowDialog(ContainerControl ?? FindForm()) != DialogResult.OK) return;
-          path = d.FileName;
-        }
+        pic.Source = img.GetAttributeValue("src", "");
+        pic.Alt = HtmlEntity.DeEntitize(img.GetAttributeValue("alt", ""));
+        pic.Width = img.GetAttributeValue("width", "");
+        pic.Height = img.GetAttributeValue("height", "");
+        pic.Border = img.GetAttributeValue("border", "");
+        pic.Align = img.GetAttributeValue("align", "");
       }
-      if (string.IsNullOrEmpty(path)) return;
-      HtmlNode img = _doc.CreateElement("img");
-      img.SetAttributeValue("src", RelativeToPage(path));
-      img.SetAttributeValue("alt", Path.GetFileNameWithoutExtension(path));
-      InsertElementAtCaret(img, false);
+      if (showDialog && !PictureDialog.Edit(ContainerControl ?? FindForm(), pic, BaseDirectory())) return;
+      if (string.IsNullOrEmpty(pic.Source)) return;
+      string src = RelativeToPage(pic.Source);
+      Action<HtmlNode> apply = n =>
+      {
+        n.SetAttributeValue("src", src);
+        n.SetAttributeValue("alt", string.IsNullOrEmpty(pic.Alt) ? Path.GetFileNameWithoutExtension(src) : pic.Alt);
+        SetOrRemove(n, "width", pic.Width);
+        SetOrRemove(n, "height", pic.Height);
+        SetOrRemove(n, "border", pic.Border);
+        SetOrRemove(n, "align", pic.Align);
+      };
+      if (img != null)
+      {
+        ChangeKeepingSelection(() => apply(img));
+        return;
+      }
+      HtmlNode el = _doc.CreateElement("img");
+      apply(el);
+      InsertElementAtCaret(el, false);
     }
 
     internal string RelativeToPage(string path)

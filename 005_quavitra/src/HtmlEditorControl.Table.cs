@@ -221,7 +221,7 @@ namespace quavitra
       return td;
     }
 
-    private static void SetOrRemove(HtmlNode n, string attr, string value)
+    internal static void SetOrRemove(HtmlNode n, string attr, string value)
     {
       if (string.IsNullOrEmpty(value)) n.Attributes.Remove(attr); else n.SetAttributeValue(attr, value);
     }
