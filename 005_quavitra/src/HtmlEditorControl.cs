@@ -377,7 +377,7 @@ namespace quavitra
     public bool CommandRedoEnabled() { return _designMode && _redo.Count > 0; }
     public bool CommandInsertPictureEnabled() { return _designMode && !_caret.IsEmpty; }
     public bool CommandInsertHorizontalLineEnabled() { return _designMode && !_caret.IsEmpty; }
-    public bool CommandInsertHyperlinkEnabled() { return _designMode && (HasSelection || _selectedElement != null); }
+    public bool CommandInsertHyperlinkEnabled() { return _designMode && !_caret.IsEmpty; }
     public bool FormatEnabled() { return _designMode && !_caret.IsEmpty; }
 
     /// <summary>The tag of an element picked as a whole (an image), "" otherwise.</summary>
