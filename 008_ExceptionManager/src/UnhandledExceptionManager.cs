@@ -2,6 +2,7 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
 
@@ -195,7 +196,8 @@ namespace ExceptionManager
                 sb.AppendLine("Stack Trace:");
                 sb.AppendLine(objEx.StackTrace);
             }
-            return sb.ToString();
+            // CRLF throughout, as the mail body turns CRLF into line breaks.
+            return Regex.Replace(sb.ToString(), "\r?\n", "\r\n");
         }
 
         static string WriteLogFile(string strReport)
