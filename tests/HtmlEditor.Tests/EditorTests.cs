@@ -285,5 +285,40 @@ namespace HtmlEditor.Tests
             Assert.Contains("colspan=\"3\"", Save(editor).ToLowerInvariant());
             Close(editor);
         }
+
+        [Fact]
+        public void TableAndCellPropertiesDialogsChangeTheSavedTable()
+        {
+            Editor editor = Open(NewPage("<table><tr><td>a</td><td>b</td></tr></table>"));
+            Key(Design(editor), Keys.Control | Keys.End);
+            Answer<TablePropertyForm>(dialog =>
+            {
+                HtmlTableProperty p = dialog.TableProperties;
+                Assert.Equal(2, p.TableColumns);
+                p.BorderSize = 3;
+                p.TableWidth = 50;
+                p.TableWidthMeasurement = MeasurementOption.Percent;
+                p.TableAlignment = TableCellHorizontalAlignOption.Center;
+                p.BackgroundColor = System.Drawing.Color.Red;
+                dialog.TableProperties = p;
+            });
+            Click(editor, "MenuItemTableProperties_Click");
+            Answer<TableCellPropertyForm>(dialog =>
+            {
+                HtmlTableCellProperty p = dialog.TableCellProperties;
+                p.VerticalAlignment = TableCellVerticalAlignOption.Top;
+                p.NoWrap = true;
+                dialog.TableCellProperties = p;
+            });
+            Click(editor, "MenuItemCellProperties_Click");
+            string saved = Save(editor).ToLowerInvariant();
+            Assert.Contains("border=\"3\"", saved);
+            Assert.Contains("50%", saved);
+            Assert.Contains("center", saved);
+            Assert.Contains("red", saved.Replace("#ff0000", "red"));
+            Assert.Contains("top", saved);
+            Assert.Contains("nowrap", saved);
+            Close(editor);
+        }
     }
 }
