@@ -24,7 +24,6 @@ namespace CDO
         readonly List<string> attachments = new List<string>();
 
         public object Configuration { get; set; }
-        public string From { get; set; }
         public string To { get; set; }
         public string CC { get; set; }
         public string BCC { get; set; }
@@ -58,7 +57,7 @@ namespace CDO
             Directory.CreateDirectory(dir);
             string boundary = "=_cdo_" + Guid.NewGuid().ToString("N");
             var sb = new StringBuilder();
-            sb.Append("From: ").Append(string.IsNullOrEmpty(From) ? Environment.UserName + "@" + Environment.MachineName : From).Append("\r\n");
+            sb.Append("From: ").Append(Environment.UserName + "@" + Environment.MachineName).Append("\r\n");
             sb.Append("To: ").Append(To).Append("\r\n");
             if (!string.IsNullOrEmpty(CC)) sb.Append("Cc: ").Append(CC).Append("\r\n");
             if (!string.IsNullOrEmpty(BCC)) sb.Append("Bcc: ").Append(BCC).Append("\r\n");
