@@ -8,6 +8,12 @@ namespace ExceptionManager.Tests
 {
     public class UnhandledExceptionManagerTests
     {
+        // The options file and the log folder go to a fresh per-user folder (ApplicationData under Mono).
+        static UnhandledExceptionManagerTests()
+        {
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "em-tests-" + Guid.NewGuid().ToString("N")));
+        }
+
         [Fact]
         public void ExceptionHandler_WritesLogWithTextsAndExtraInfo()
         {
