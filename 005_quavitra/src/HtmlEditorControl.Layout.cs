@@ -290,8 +290,7 @@ namespace quavitra
         l.Add(s);
       }
       _layoutValid = true;
-      if (IsHandleCreated || true)
-        AutoScrollMinSize = new Size(0, (int)_docHeight);
+      AutoScrollMinSize = new Size(0, (int)_docHeight);
     }
 
     /// <summary>Lays out the children of a block element from y on; inline runs are gathered into lines.</summary>

@@ -590,34 +590,27 @@ namespace quavitra
       foreach (Frag f in _frags)
       {
         if (!f.Back.IsEmpty) using (Brush br = new SolidBrush(f.Back)) g.FillRectangle(br, f.X, f.Y, f.W, f.H);
+        // the selected characters of the run: [c0, c1)
+        int c0 = -1, c1 = -1;
         if (sel)
         {
           int fi = IndexOf(f.Node);
           if (fi >= si && fi <= ei)
           {
             int a = fi == si ? s.Offset : 0, z = fi == ei ? en.Offset : int.MaxValue;
-            float x0 = -1, x1 = -1;
             for (int c = 0; c < f.Text.Length; c++)
-            {
-              if (f.Raw[c] >= a && f.Raw[c] < z)
-              {
-                if (x0 < 0) x0 = f.CharX[c];
-                x1 = f.CharX[c + 1];
-              }
-            }
-            if (x0 >= 0) g.FillRectangle(SystemBrushes.Highlight, f.X + x0, f.Y, x1 - x0, f.H);
+              if (f.Raw[c] >= a && f.Raw[c] < z) { if (c0 < 0) c0 = c; c1 = c + 1; }
           }
         }
-        using (Brush br = new SolidBrush(f.Fore)) g.DrawString(f.Text, f.Font, br, f.X, f.Y, Typo);
-        if (sel)
+        using (Brush br = new SolidBrush(f.Fore))
         {
-          int fi = IndexOf(f.Node);
-          if (fi >= si && fi <= ei)
+          if (c0 < 0) g.DrawString(f.Text, f.Font, br, f.X, f.Y, Typo);
+          else
           {
-            int a = fi == si ? s.Offset : 0, z = fi == ei ? en.Offset : int.MaxValue;
-            for (int c = 0; c < f.Text.Length; c++)
-              if (f.Raw[c] >= a && f.Raw[c] < z)
-                g.DrawString(f.Text[c].ToString(), f.Font, SystemBrushes.HighlightText, f.X + f.CharX[c], f.Y, Typo);
+            if (c0 > 0) g.DrawString(f.Text.Substring(0, c0), f.Font, br, f.X, f.Y, Typo);
+            g.FillRectangle(SystemBrushes.Highlight, f.X + f.CharX[c0], f.Y, f.CharX[c1] - f.CharX[c0], f.H);
+            g.DrawString(f.Text.Substring(c0, c1 - c0), f.Font, SystemBrushes.HighlightText, f.X + f.CharX[c0], f.Y, Typo);
+            if (c1 < f.Text.Length) g.DrawString(f.Text.Substring(c1), f.Font, br, f.X + f.CharX[c1], f.Y, Typo);
           }
         }
       }
@@ -662,8 +655,14 @@ namespace quavitra
     {
       base.OnMouseDown(e);
       Focus();
-      if (e.Button != MouseButtons.Left) return;
       PointF pt = DocPoint(e.Location);
+      if (e.Button == MouseButtons.Right && !HasSelection && _selectedElement == null)
+      {
+        // the context menu acts where it was opened
+        TextPos at = HitTest(pt);
+        if (!at.IsEmpty) { _anchor = _caret = at; _selectedCells = null; OnSelectionMoved(); }
+      }
+      if (e.Button != MouseButtons.Left) return;
       HtmlNode img = HitImage(pt);
       if (img != null)
       {
