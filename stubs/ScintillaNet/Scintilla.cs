@@ -22,6 +22,7 @@ namespace ScintillaNet
 
         private bool _internal;            // text set by the control itself (fold, undo)
         private string _full;              // the whole text while some block is folded
+        private bool _renderPending;
         private readonly SortedDictionary<int, int> _collapsed = new SortedDictionary<int, int>();
         private Dictionary<int, int> _foldMap;
         private int _lastSelStart = -1, _lastSelLength = -1;
@@ -72,6 +73,7 @@ namespace ScintillaNet
             {
                 _collapsed.Clear();
                 _full = null;
+                _renderPending = false;
                 ReadOnly = false;
                 SetTextInternal(value ?? string.Empty, 0);
                 UndoRedo.Reset();
@@ -245,13 +247,25 @@ namespace ScintillaNet
             if (_full == null) _full = base.Text;
             if (_collapsed.ContainsKey(line)) _collapsed.Remove(line);
             else _collapsed[line] = end;
+            // Fold All toggles line after line: the view is redrawn once, after the last.
+            if (_renderPending) return;
+            _renderPending = true;
+            if (IsHandleCreated) BeginInvoke((MethodInvoker)RenderPending);
+            else RenderPending();
+        }
+
+        private void RenderPending()
+        {
+            if (!_renderPending) return;
+            _renderPending = false;
             RenderFolds();
         }
 
         internal void UnfoldAll()
         {
-            if (_collapsed.Count == 0) return;
+            if (_full == null) return;
             _collapsed.Clear();
+            _renderPending = false;
             RenderFolds();
         }
 
