@@ -121,6 +121,13 @@ namespace MultimediaExplorer
 		
 		private void watcher_Renamed(object sender, RenamedEventArgs e)
 		{
+			// Mono reports a folder moved into another folder as renamed; it is a delete and a create
+			if (System.IO.Path.GetDirectoryName(e.Name) != System.IO.Path.GetDirectoryName(e.OldName))
+			{
+				watcher_Deleted(sender, new FileSystemEventArgs(WatcherChangeTypes.Deleted, ((FileSystemWatcher)sender).Path, e.OldName));
+				watcher_Created(sender, e);
+				return;
+			}
 			string[] lNames = e.Name.Split(System.IO.Path.DirectorySeparatorChar);
 			
 			FileNode lNode = FindObjectNode(e.OldName);

@@ -955,7 +955,11 @@ namespace MultimediaExplorer
                 }
                 if (diContentFolder != null && diContentFolder.Exists)
                 {
-                    System.Diagnostics.Process.Start(diContentFolder.FullName);
+                    // Mono's shell execute does not hand a folder on to the desktop: xdg-open does
+                    if (Environment.OSVersion.Platform == PlatformID.Unix)
+                        System.Diagnostics.Process.Start("xdg-open", "\"" + diContentFolder.FullName + "\"");
+                    else
+                        System.Diagnostics.Process.Start(diContentFolder.FullName);
                 }
             }
         }
@@ -1463,6 +1467,12 @@ namespace MultimediaExplorer
                                                ErrorDialog = true,
                                                UseShellExecute = true
                                            };
+                // Mono's shell execute does not hand a document on to the desktop: xdg-open does
+                if (Environment.OSVersion.Platform == PlatformID.Unix)
+                {
+                    psi.Arguments = "\"" + fi.FullName + "\"";
+                    psi.FileName = "xdg-open";
+                }
                 try
                 {
                     System.Diagnostics.Process.Start(psi);

@@ -16,6 +16,8 @@ namespace ExplorerExample
 				MessageBox.Show("No such folder: " + folder, "Explorer Example");
 				return;
 			}
+			// As rundll32.exe lies on the Windows path, its stand-in lies next to this program.
+			Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory;
 			Application.EnableVisualStyles();
 			Application.Run(new MainForm(folder));
 		}

@@ -287,6 +287,8 @@ namespace MultimediaExplorer.Tests
 			WaitFor(() => Find("archive.zip") != null && Find("data.zip") == null);
 			File.Delete(Path.Combine(_dir, "new.txt"));
 			WaitFor(() => Find("new.txt") == null);
+			Directory.Move(Path.Combine(_dir, "images"), Path.Combine(_dir, "pages", "images"));
+			WaitFor(() => Find("images") != null && Find("images").Parent == Find("pages"));
 		}
 
 		[Fact]
