@@ -140,6 +140,8 @@ namespace MultimediaExplorer
 						        delegate(Node pNode, string[] pObjects)
 						        {
 						        	pNode.Text = pObjects[pObjects.Length-1];
+						        	// a renamed folder lists its files from its new path when it is expanded
+						        	if (pNode.Tag is DirectoryInfo) pNode.Tag = ((FileNode)pNode).ObjectInfo = new DirectoryInfo(e.FullPath);
 						        }), lNode, lNames);
 				}
 				catch {}

@@ -289,6 +289,10 @@ namespace MultimediaExplorer.Tests
 			WaitFor(() => Find("new.txt") == null);
 			Directory.Move(Path.Combine(_dir, "images"), Path.Combine(_dir, "pages", "images"));
 			WaitFor(() => Find("images") != null && Find("images").Parent == Find("pages"));
+			Directory.Move(Path.Combine(_dir, "pages"), Path.Combine(_dir, "docs"));
+			WaitFor(() => Find("docs") != null);
+			Find("docs").Expanded = true;
+			Assert.Equal("images", Names(Find("docs")));
 		}
 
 		[Fact]
