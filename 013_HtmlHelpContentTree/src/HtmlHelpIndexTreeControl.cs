@@ -226,7 +226,7 @@ namespace HtmlHelpContentTree
             // The parsed list becomes the data source itself, not a copy. Adding to or removing
             // from _indexList or DataSource therefore changes the same list, and a BindingRefresh
             // makes the tree show it.
-            _indexList = HHKParser.ParseHHK(FileName);
+            _indexList = HHKParser.ParseHHK(FileName, ref _properties);
             
             // bind
             ftvIndexTree.DataBinding.DataSource = _indexList;
