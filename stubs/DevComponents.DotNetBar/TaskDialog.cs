@@ -121,8 +121,12 @@ namespace DevComponents.DotNetBar
             eTaskDialogButton wanted = info.DialogButtons;
             if (wanted == 0) wanted = eTaskDialogButton.Ok;
             Button first = null;
+            eTaskDialogResult closeResult = eTaskDialogResult.None;
             if ((wanted & eTaskDialogButton.Cancel) != 0)
+            {
                 CancelButton = AddButton(buttons, "Cancel", eTaskDialogResult.Cancel, ref first);
+                closeResult = eTaskDialogResult.Cancel;
+            }
             if ((wanted & eTaskDialogButton.No) != 0)
                 AddButton(buttons, "No", eTaskDialogResult.No, ref first);
             if ((wanted & eTaskDialogButton.Yes) != 0)
@@ -130,10 +134,16 @@ namespace DevComponents.DotNetBar
             if ((wanted & eTaskDialogButton.Ok) != 0)
             {
                 Button ok = AddButton(buttons, "OK", eTaskDialogResult.Ok, ref first);
-                if (CancelButton == null && wanted == eTaskDialogButton.Ok) CancelButton = ok;
+                if (CancelButton == null && wanted == eTaskDialogButton.Ok)
+                {
+                    CancelButton = ok;
+                    closeResult = eTaskDialogResult.Ok;
+                }
             }
-            // Closing by the title bar counts as Cancel only when a Cancel button is offered.
+            // The title bar's close box is offered only where Escape has a button to press (Cancel,
+            // or OK when it stands alone), and closing there gives that button's result.
             ControlBox = CancelButton != null;
+            FormClosing += delegate { if (Result == eTaskDialogResult.None) Result = closeResult; };
             AcceptButton = first;
             ActiveControl = first;
         }
