@@ -205,6 +205,32 @@ namespace quavitra
       bool brk = false;
       HtmlNode body = Body;
       if (body != null) Walk(body, ref g, ref brk);
+      _caret = Repair(_caret);
+      _anchor = Repair(_anchor);
+    }
+
+    /// <summary>
+    /// A place on a node that is no (longer a) content text node moves to the nearest content
+    /// text after it (or before it at the page's end), so that commands always have a caret.
+    /// </summary>
+    private TextPos Repair(TextPos p)
+    {
+      if (p.Node == null || _textIndex.ContainsKey(p.Node) || _texts.Count == 0) return p;
+      if (IsAncestor(_doc.DocumentNode, p.Node))
+      {
+        HtmlNode before = null;
+        bool passed = false;
+        foreach (HtmlNode n in Body.Descendants())
+        {
+          if (n == p.Node) { passed = true; continue; }
+          if (!_textIndex.ContainsKey(n)) continue;
+          if (passed) return new TextPos(n, 0);
+          before = n;
+        }
+        if (before != null) return new TextPos(before, TextOf(before).Length);
+      }
+      HtmlNode last = _texts[_texts.Count - 1];
+      return new TextPos(last, TextOf(last).Length);
     }
 
     private void Walk(HtmlNode n, ref int g, ref bool brk)
@@ -323,7 +349,15 @@ namespace quavitra
       return null;
     }
 
-    internal static HtmlNode CellOf(HtmlNode n) { return Ancestor(n, "td", "th"); }
+    /// <summary>The table cell n stands in (a td or th in a row of a table), null outside one.</summary>
+    internal static HtmlNode CellOf(HtmlNode n)
+    {
+      HtmlNode c = Ancestor(n, "td", "th");
+      HtmlNode tr = c == null ? null : c.ParentNode;
+      if (tr == null || tr.Name != "tr" || tr.ParentNode == null) return null;
+      string holder = tr.ParentNode.Name;
+      return holder == "table" || holder == "tbody" || holder == "thead" || holder == "tfoot" ? c : null;
+    }
 
     internal static bool IsAncestor(HtmlNode anc, HtmlNode n)
     {

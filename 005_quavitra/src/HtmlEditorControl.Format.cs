@@ -225,10 +225,11 @@ namespace quavitra
     }
 
     /// <summary>The blocks the selection touches; an inline run directly in body or a cell is made a paragraph first.</summary>
-    internal List<HtmlNode> SelectedBlocks(bool makeParagraphs)
+    internal List<HtmlNode> SelectedBlocks(bool makeParagraphs, Func<HtmlNode, bool> which = null)
     {
       List<HtmlNode> texts = HasSelection ? TextsBetween(SelStart, SelEnd) : new List<HtmlNode>();
       if (texts.Count == 0 && !_caret.IsEmpty) texts.Add(_caret.Node);
+      if (which != null) texts = texts.Where(which).ToList();
       List<HtmlNode> blocks = new List<HtmlNode>();
       foreach (HtmlNode t in texts)
       {
@@ -239,7 +240,8 @@ namespace quavitra
           b = MakeParagraph(t, b);
         if (!blocks.Contains(b)) blocks.Add(b);
       }
-      return blocks;
+      // a block holding another selected one is left out, so no block is moved into itself
+      return blocks.Where(b => !blocks.Any(o => o != b && IsAncestor(b, o))).ToList();
     }
 
     private static bool IsContainerBlock(HtmlNode b)
@@ -435,7 +437,8 @@ namespace quavitra
           foreach (HtmlNode li in items) LiftOutOfList(li);
           return;
         }
-        List<HtmlNode> blocks = SelectedBlocks(true);
+        // text already in a list stays where it is; the other paragraphs become a list
+        List<HtmlNode> blocks = SelectedBlocks(true, t => Ancestor(t, "li") == null);
         if (blocks.Count == 0) return;
         HtmlNode newList = _doc.CreateElement(listTag);
         blocks[0].ParentNode.InsertBefore(newList, blocks[0]);
@@ -452,6 +455,7 @@ namespace quavitra
     internal void LiftOutOfList(HtmlNode li)
     {
       HtmlNode l = li.ParentNode;
+      if (l == null || l.ParentNode == null) return;
       HtmlNode after = l.CloneNode(false);
       for (HtmlNode x = li.NextSibling; x != null; ) { HtmlNode nx = x.NextSibling; x.Remove(); after.AppendChild(x); x = nx; }
       li.Remove();

@@ -177,7 +177,9 @@ namespace quavitra
     private HtmlNode CurrentTable()
     {
       if (_selectedElement != null && _selectedElement.Name == "table") return _selectedElement;
-      return _caret.IsEmpty ? null : Ancestor(_caret.Node, "table");
+      if (_caret.IsEmpty) return null;
+      HtmlNode cell = CellOf(_caret.Node);
+      return Ancestor(cell ?? _caret.Node, "table");
     }
 
     public bool IsSelectionTable() { return CurrentTable() != null; }

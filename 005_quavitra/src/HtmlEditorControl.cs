@@ -172,6 +172,8 @@ namespace quavitra
     /// <summary>Keeps the page as it is before a change, for Undo.</summary>
     internal void BeginChange(bool typing = false, bool deleting = false)
     {
+      if (Texts.Count > 0 && (IndexOf(_caret.Node) < 0 || !IsAncestor(_doc.DocumentNode, _caret.Node))) { _caret = Repair(_caret); _anchor = _caret; }
+      if (Texts.Count > 0 && (IndexOf(_anchor.Node) < 0 || !IsAncestor(_doc.DocumentNode, _anchor.Node))) _anchor = _caret;
       if (typing && _lastWasTyping && _lastWasDeleting == deleting && _undo.Count > 0) return;
       _lastWasDeleting = deleting;
       _undo.Add(new Snapshot { Html = WriteSource(), Anchor = ToGlobal(_anchor), Caret = ToGlobal(_caret) });
@@ -299,15 +301,23 @@ namespace quavitra
       d.LoadHtml("<body>" + html + "</body>");
       HtmlNode b = d.DocumentNode.SelectSingleNode("//body");
       foreach (HtmlNode t in b.Descendants().Where(IsText).ToList()) SetText(t, HtmlEntity.DeEntitize(TextOf(t)));
+      // parts of table rows copied without their table go in as their contents
+      foreach (HtmlNode x in b.Descendants().Where(n => "td th tr tbody thead tfoot caption".Split(' ').Contains(n.Name) && Ancestor(n, "table") == null).ToList())
+      {
+        foreach (HtmlNode ch in x.ChildNodes.ToList()) { ch.Remove(); x.ParentNode.InsertBefore(ch, x); }
+        if (x.Name == "td" || x.Name == "th") x.ParentNode.InsertBefore(d.CreateTextNode(" "), x);
+        x.Remove();
+      }
       List<HtmlNode> nodes = b.ChildNodes.Where(n => !(IsText(n) && TextOf(n).Trim().Length == 0 && IsBlock(n.PreviousSibling ?? n.NextSibling))).ToList();
       if (nodes.Count == 1 && IsBlock(nodes[0]) && !nodes[0].ChildNodes.Any(IsBlock) && nodes[0].Name != "table" && nodes[0].Name != "hr")
         nodes = nodes[0].ChildNodes.ToList();     // one paragraph: its text goes in at the caret
       HtmlNode block = BlockOf(_caret.Node);
-      if (nodes.Any(IsBlock) && block != null && !IsContainerBlock(block))
+      HtmlNode limit = block == null ? null : IsContainerBlock(block) ? ChildOn(block, _caret.Node) : block;
+      if (nodes.Any(IsBlock) && limit != null && !IsText(limit))
       {
-        // paragraphs go between the two halves of the caret's paragraph
-        HtmlNode after = SplitTree(_caret, block);
-        HtmlNode prev = block;
+        // paragraphs go between the two halves of the caret's paragraph (or inline run)
+        HtmlNode after = SplitTree(_caret, limit);
+        HtmlNode prev = limit;
         foreach (HtmlNode n in nodes) { HtmlNode copy = n.CloneNode(true); prev.ParentNode.InsertAfter(copy, prev); prev = copy; }
         DomChanged();
         HtmlNode t0 = after.Descendants().FirstOrDefault(IsText);
