@@ -165,8 +165,6 @@ namespace quavitra
     private void ToggleInline(string[] names, string create, string[] exclusive)
     {
       if (!_designMode && IsHandleCreated) return;
-      bool empty = !HasSelection;
-      int caret = ToGlobal(_caret);
       ChangeKeepingSelection(() =>
       {
         List<HtmlNode> nodes = SplitSelection();

@@ -535,11 +535,7 @@ namespace quavitra
         for (int k = i; k < j; k++)
         {
           Atom a = atoms[k];
-          if (a.Break)
-          {
-            if (a.Node != null && IsText(a.Node)) continue;
-            continue;
-          }
+          if (a.Break) continue;
           if (a.Img != null)
           {
             Image im = a.Img.Name == "img" ? LoadImage(a.Img.GetAttributeValue("src", "")) : null;
