@@ -58,16 +58,16 @@ namespace HtmlEditor
             contextMenuItemCopy.Enabled = this.htmlEditorControl.CommandCopyEnabled() || htmlEditorControl.SelectionText().Length > 0;
             contextMenuItemPaste.Enabled = this.htmlEditorControl.CommandPasteEnabled();
             contextMenuSeparator1.Visible = this.htmlEditorControl.IsSelectionTable();
-            contextMenuSeparator2.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemInsertColumn.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemInsertRow.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemDeleteColumns.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemDeleteRows.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemDeleteCells.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemMergeCells.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemSplitCells.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemTableProperties.Visible = contextMenuSeparator1.Visible;
-            contextMenuItemCellProperties.Visible = contextMenuSeparator1.Visible;
+            contextMenuSeparator2.Visible = contextMenuSeparator1.Available;
+            contextMenuItemInsertColumn.Visible = contextMenuSeparator1.Available;
+            contextMenuItemInsertRow.Visible = contextMenuSeparator1.Available;
+            contextMenuItemDeleteColumns.Visible = contextMenuSeparator1.Available;
+            contextMenuItemDeleteRows.Visible = contextMenuSeparator1.Available;
+            contextMenuItemDeleteCells.Visible = contextMenuSeparator1.Available;
+            contextMenuItemMergeCells.Visible = contextMenuSeparator1.Available;
+            contextMenuItemSplitCells.Visible = contextMenuSeparator1.Available;
+            contextMenuItemTableProperties.Visible = contextMenuSeparator1.Available;
+            contextMenuItemCellProperties.Visible = contextMenuSeparator1.Available;
             contextMenuItemInsertRow.Enabled = (htmlEditorControl.GetCellElement(true) != null);
             contextMenuItemInsertColumn.Enabled = contextMenuItemInsertRow.Enabled;
             contextMenuItemDeleteColumns.Enabled = contextMenuItemInsertRow.Enabled;
@@ -81,7 +81,8 @@ namespace HtmlEditor
             contextMenuItemFont.Visible = htmlEditorControl.FormatEnabled();
             contextMenuItemImagProperties.Visible = htmlEditorControl.GetSelectionControlTag().Equals("IMG",
                   StringComparison.CurrentCultureIgnoreCase);
-            contextMenuSeparator3.Visible = contextMenuItemFont.Visible || contextMenuItemImagProperties.Visible;
+            // Visible reads false until the menu shows: Available holds what was just set.
+            contextMenuSeparator3.Visible = contextMenuItemFont.Available || contextMenuItemImagProperties.Available;
         }
 
         private void MenuItemView_DropDownOpening(object sender, EventArgs e)
