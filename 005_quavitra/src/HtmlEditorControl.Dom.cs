@@ -539,16 +539,7 @@ namespace quavitra
           || block.Name == "blockquote" || block.Name == "div" && block.ChildNodes.Any(IsBlock))
       {
         // wrap the inline run around the caret into a paragraph
-        HtmlNode top = ChildOn(block, p.Node);
-        HtmlNode first = top, last = top;
-        while (first.PreviousSibling != null && !IsBlock(first.PreviousSibling)) first = first.PreviousSibling;
-        while (last.NextSibling != null && !IsBlock(last.NextSibling)) last = last.NextSibling;
-        HtmlNode para = _doc.CreateElement("p");
-        block.InsertBefore(para, first);
-        List<HtmlNode> run = new List<HtmlNode>();
-        for (HtmlNode x = first; x != null; x = x.NextSibling) { run.Add(x); if (x == last) break; }
-        foreach (HtmlNode x in run) { x.Remove(); para.AppendChild(x); }
-        block = para;
+        block = MakeParagraph(p.Node, block);
       }
       HtmlNode right = SplitTree(p, block);
       if (right.Name.Length == 2 && right.Name[0] == 'h' && IsEmptyElement(right))
