@@ -55,7 +55,12 @@ Public Class FormLicenseEntry
 
     Private Sub btnOrder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOrder.Click
         ' The order address comes from the hidden label, so it is changed there.
-        System.Diagnostics.Process.Start(Me.lblOrderURL.Text)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            ' Mono's shell execute does not hand an address on to the desktop: xdg-open does.
+            System.Diagnostics.Process.Start("xdg-open", """" & Me.lblOrderURL.Text & """")
+        Else
+            System.Diagnostics.Process.Start(Me.lblOrderURL.Text)
+        End If
     End Sub
 
     Private Sub ReportError(ByVal ex As Exception)
