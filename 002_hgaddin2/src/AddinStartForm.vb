@@ -135,7 +135,7 @@ Public Class AddinStartForm
                           Environment.NewLine & _
                           "Do you want to download the BrireRen full version?", _
                           CType(MsgBoxStyle.OkCancel + MsgBoxStyle.Question, MsgBoxStyle))) Then
-            Help.ShowHelp(Me, "http://www.vendor.example/download.htm")
+            ShowHelp("http://www.vendor.example/download.htm")
         End If
 
     End Sub
@@ -325,11 +325,18 @@ Public Class AddinStartForm
 
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
         Try
-            Help.ShowHelp(Me, "http://www.vendor.example/help/AddinStartForm.htm")
+            ShowHelp("http://www.vendor.example/help/AddinStartForm.htm")
 
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the help page url. Mono has no help viewer: on Unix the desktop's opener (xdg-open) takes it.
+    ''' </summary>
+    Private Sub ShowHelp(ByVal url As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & url & """") Else Help.ShowHelp(Me, url)
     End Sub
 
     ''' <summary>
@@ -417,6 +424,8 @@ Public Class AddinStartForm
         Dim Notepa As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo("notepad.exe")
         Notepa.Arguments = sFile
         Notepa.UseShellExecute = True
+        ' Mono cannot start Notepad: on Unix the desktop's opener (xdg-open) takes the file.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Notepa = New ProcessStartInfo("xdg-open", """" & sFile & """")
         Notepad.StartInfo = Notepa
         Dim iLeft As Integer = Me.Left
         LifeTimer.Enabled = False
@@ -541,7 +550,7 @@ Public Class AddinStartForm
     Private Sub AddinStartForm_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         If (e.KeyCode = Keys.F1) Then
             Try
-                Help.ShowHelp(Me, "http://www.vendor.example/help/AddinStartForm.htm")
+                ShowHelp("http://www.vendor.example/help/AddinStartForm.htm")
 
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
