@@ -307,6 +307,15 @@ namespace lorbetec
 
         public static void ShowTextInNotepad(string textOut)
         {
+            // Mono cannot start Notepad: on Unix the text goes into a temporary .txt file that the
+            // desktop's opener (xdg-open) takes.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+            {
+                string textFile = Path.Combine(GetTempDirectory(), "Details.txt");
+                File.WriteAllText(textFile, textOut);
+                System.Diagnostics.Process.Start("xdg-open", "\"" + textFile + "\"");
+                return;
+            }
             System.Diagnostics.Process myProc = new System.Diagnostics.Process();
             System.Diagnostics.ProcessStartInfo start = new System.Diagnostics.ProcessStartInfo("notepad.exe");
             start.UseShellExecute = false;

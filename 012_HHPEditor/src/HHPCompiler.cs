@@ -297,7 +297,9 @@ namespace HHPEditor
             {
                 if (hasLogFile)
                 {
-                    Process.Start("notepad.exe", logFile);
+                    // Mono cannot start Notepad: on Unix the desktop's opener (xdg-open) takes the log.
+                    if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", "\"" + logFile + "\"");
+                    else Process.Start("notepad.exe", logFile);
                 }
                 else
                 {
