@@ -135,7 +135,7 @@ Public Class AddinStartForm
                           Environment.NewLine & _
                           "Do you want to download the BrireRen full version?", _
                           CType(MsgBoxStyle.OkCancel + MsgBoxStyle.Question, MsgBoxStyle))) Then
-            ShowHelp("http://www.vendor.example/download.htm")
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", "http://www.vendor.example/download.htm") Else Help.ShowHelp(Me, "http://www.vendor.example/download.htm")
         End If
 
     End Sub
@@ -325,18 +325,11 @@ Public Class AddinStartForm
 
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
         Try
-            ShowHelp("http://www.vendor.example/help/AddinStartForm.htm")
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", "http://www.vendor.example/help/AddinStartForm.htm") Else Help.ShowHelp(Me, "http://www.vendor.example/help/AddinStartForm.htm")
 
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' Shows the help page url. Mono has no help viewer: on Unix the desktop's opener (xdg-open) takes it.
-    ''' </summary>
-    Private Sub ShowHelp(ByVal url As String)
-        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & url & """") Else Help.ShowHelp(Me, url)
     End Sub
 
     ''' <summary>
@@ -550,7 +543,7 @@ Public Class AddinStartForm
     Private Sub AddinStartForm_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         If (e.KeyCode = Keys.F1) Then
             Try
-                ShowHelp("http://www.vendor.example/help/AddinStartForm.htm")
+                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", "http://www.vendor.example/help/AddinStartForm.htm") Else Help.ShowHelp(Me, "http://www.vendor.example/help/AddinStartForm.htm")
 
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
