@@ -18,8 +18,7 @@ namespace HHPEditor
     public class HHPCompiler
     {
         //---------------------------------------------------------------------
-        [DllImport("kernel32.dll")]
-        private static extern int GetThreadLocale();
+        private static int GetThreadLocale() { return System.Threading.Thread.CurrentThread.CurrentCulture.LCID; }
 
         //---------------------------------------------------------------------
         public event EventHandler CopyProjectStarted = delegate { };
