@@ -2,12 +2,19 @@
 // HHPEditor.HHPCompiler runs it: compiles the project with chmcmd (Debian package fp-utils) and
 // prints the compiler's log on standard output. chmcmd reads no "#include" in [FILES] and wants
 // [MAP] before [ALIAS], so it is given a copy of the project with the includes written out and
-// [MAP] moved up; the .chm lands where the project's "Compiled file" says.
+// [MAP] moved up; the .chm lands where the project's "Compiled file" says. chmcmd does not decode
+// character references in the contents and index files as hhc.exe does ("topics&#47;a.htm"), so for
+// the run those files are swapped for copies with the references in param values decoded (under
+// their own names, which the .chm keeps; the originals wait beside them as .original) and put back
+// after. hhc.exe leaves no .chm when it fails; the one chmcmd leaves then is removed.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Globalization;
+using System.Net;
 using System.Text;
+using System.Text.RegularExpressions;
 
 namespace hhc
 {
@@ -28,9 +35,11 @@ namespace hhc
             }
             string dir = Path.GetDirectoryName(hhp);
             string copy = Path.Combine(dir, "~" + Path.GetFileNameWithoutExtension(hhp) + ".chmcmd.hhp");
-            File.WriteAllText(copy, Prepare(hhp, dir), new UTF8Encoding(false));
+            List<string> sitemaps = new List<string>();
+            string compiled;
             try
             {
+                File.WriteAllText(copy, Prepare(hhp, dir, sitemaps, out compiled), new UTF8Encoding(false));
                 ProcessStartInfo psi = new ProcessStartInfo("chmcmd", "\"" + Path.GetFileName(copy) + "\"");
                 psi.WorkingDirectory = dir;
                 psi.UseShellExecute = false;
@@ -42,33 +51,42 @@ namespace hhc
                     p.BeginErrorReadLine();
                     Console.Write(p.StandardOutput.ReadToEnd());
                     p.WaitForExit();
+                    if (p.ExitCode != 0 && compiled != null) File.Delete(Path.Combine(dir, compiled));
                     return p.ExitCode;
                 }
             }
             finally
             {
                 File.Delete(copy);
+                foreach (string sitemap in sitemaps) { File.Delete(sitemap); File.Move(sitemap + ".original", sitemap); }
             }
         }
 
         // The project text as chmcmd takes it.
-        private static string Prepare(string hhp, string dir)
+        private static string Prepare(string hhp, string dir, List<string> sitemaps, out string compiled)
         {
             List<string> head = new List<string>();
             List<string> map = new List<string>();
             List<string> current = head;
             string section = "";
-            bool hasCompiledFile = false;
+            compiled = null;
+            int language = 0x409;
+            List<string> found = new List<string>();
             foreach (string raw in File.ReadAllLines(hhp, Encoding.Default))
             {
                 string line = raw.Trim();
+                string key = line.Split('=')[0].Trim().ToLowerInvariant(), value = line.Substring(line.IndexOf('=') + 1).Trim();
                 if (line.StartsWith("["))
                 {
                     section = line.ToUpperInvariant();
                     current = section == "[MAP]" ? map : head;
                 }
-                else if (section == "[OPTIONS]" && line.ToLowerInvariant().StartsWith("compiled file"))
-                    hasCompiledFile = true;
+                else if (section == "[OPTIONS]" && key == "compiled file")
+                    compiled = value;
+                else if (section == "[OPTIONS]" && key == "language")
+                    language = Convert.ToInt32(value.Split(' ')[0], 16);
+                else if (section == "[OPTIONS]" && (key == "contents file" || key == "index file") && File.Exists(Path.Combine(dir, value.Replace('\\', '/'))))
+                    found.Add(Path.Combine(dir, value.Replace('\\', '/')));
                 if (section == "[FILES]" && line.ToLowerInvariant().StartsWith("#include"))
                 {
                     string included = Path.Combine(dir, line.Substring(8).Trim().Replace('\\', '/'));
@@ -80,8 +98,17 @@ namespace hhc
                 current.Add(raw);
             }
             int options = head.FindIndex(l => l.Trim().ToUpperInvariant() == "[OPTIONS]");
-            if (!hasCompiledFile && options >= 0)
-                head.Insert(options + 1, "Compiled file=" + Path.GetFileNameWithoutExtension(hhp) + ".chm");
+            if (compiled == null && options >= 0)
+                head.Insert(options + 1, "Compiled file=" + (compiled = Path.GetFileNameWithoutExtension(hhp) + ".chm"));
+            // The contents and index files are in the language's code page, as HHPCompiler prepares them.
+            Encoding encoding = Encoding.GetEncoding(new CultureInfo(language).TextInfo.ANSICodePage);
+            foreach (string sitemap in found)
+            {
+                File.Move(sitemap, sitemap + ".original");
+                sitemaps.Add(sitemap);
+                File.WriteAllText(sitemap, Regex.Replace(File.ReadAllText(sitemap + ".original", encoding), "(?i)<param[^>]*value=\"[^\"]*",
+                    m => Regex.Replace(m.Value, "(?i)&#x?[0-9a-f]+;", r => WebUtility.HtmlDecode(r.Value))), encoding);
+            }
             // [MAP] goes where [ALIAS] began, or at the end when there is no [ALIAS].
             int alias = head.FindIndex(l => l.Trim().ToUpperInvariant() == "[ALIAS]");
             if (alias < 0) head.AddRange(map); else head.InsertRange(alias, map);
