@@ -1,6 +1,8 @@
 using System;
 using System.Diagnostics;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using HHPEditor;
 using Xunit;
 
@@ -30,30 +32,39 @@ namespace HHPEditor.Tests
             }
         }
 
-        [Fact]
-        public void CompileListsPagesWritesFileListAndYieldsChm()
+        private static string NewProject()
         {
             // HHPCompiler finds hhc.exe under %ProgramFiles%\HTML Help Workshop: here the stand-in.
             string programFiles = ProjectFileTests.NewDir();
             Directory.CreateDirectory(Path.Combine(programFiles, "HTML Help Workshop"));
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "hhc.exe"), Path.Combine(programFiles, "HTML Help Workshop", "hhc.exe"));
             Environment.SetEnvironmentVariable("ProgramFiles", programFiles);
+            return ProjectFileTests.NewDir();
+        }
 
-            string dir = ProjectFileTests.NewDir();
+        [Fact]
+        public void CompileListsPagesWritesFileListAndYieldsChm()
+        {
+            string dir = NewProject();
             Page(Path.Combine(dir, "index.html"), "<link rel=\"stylesheet\" href=\"style.css\"></head><body><a href=\"topics/one.html\">1</a>");
             Page(Path.Combine(dir, "topics", "one.html"), "</head><body>a \u2013 b <a href=\"two.html#x\">2</a>");
             Page(Path.Combine(dir, "topics", "two.html"), "</head><body>two");
             Page(Path.Combine(dir, "unused.html"), "</head><body>not linked");
             File.WriteAllText(Path.Combine(dir, "style.css"), "body { }");
             File.WriteAllText(Path.Combine(dir, "p.hhc"), Sitemap("index.html"));
-            File.WriteAllText(Path.Combine(dir, "p.hhk"), Sitemap("topics/one.html"));
+            // The index as 013 writes it: "/" as a character reference, which hhc.exe decodes.
+            File.WriteAllText(Path.Combine(dir, "p.hhk"), Sitemap("topics&#47;one.html"));
             File.WriteAllText(Path.Combine(dir, "p.hhp"), "[OPTIONS]\nCompiled file=p.chm\nContents file=p.hhc\nIndex file=p.hhk\n" +
-                "Default topic=index.html\nLanguage=0x409 English (United States)\nError log file=p.log\n[FILES]\n#include p_files.txt\n" +
+                "Default topic=index.html\nLanguage=0x407 German (Germany)\nError log file=p.log\n[FILES]\n#include p_files.txt\n" +
                 "[ALIAS]\nIDH_ONE=topics/one.html\n[MAP]\n#define IDH_ONE 10\n");
 
+            // A German project compiles directly when the calling thread's locale is German.
             HHP hhp = new HHPReader().Read(Path.Combine(dir, "p.hhp"));
             HHPCompiler compiler = new HHPCompiler(hhp);
-            Assert.True(compiler.CompileHHP());
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try { Assert.True(compiler.CompileHHP()); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
 
             // Pages come from the default topic, contents, index and links followed from them.
             Assert.Equal(new[] { "index.html", Path.Combine("topics", "one.html"), Path.Combine("topics", "two.html") },
@@ -61,6 +72,7 @@ namespace HHPEditor.Tests
             Assert.Equal(new[] { "index.html", "topics/one.html", "topics/two.html", "style.css" },
                 File.ReadAllText(Path.Combine(dir, "p_files.txt")).Replace('\\', '/').Trim().Split('\n'));
             Assert.Contains("Writing CHM", File.ReadAllText(Path.Combine(dir, "p.log")));
+            Assert.DoesNotContain("Anchor topics&#47;one.html undefined", File.ReadAllText(Path.Combine(dir, "p.log")));
 
             string list = Run("chmls", "list \"" + Path.Combine(dir, "p.chm") + "\"");
             Assert.Contains("/topics/two.html", list);
@@ -71,6 +83,23 @@ namespace HHPEditor.Tests
             Run("chmls", "extract \"" + Path.Combine(dir, "p.chm") + "\" /topics/one.html \"" + extracted + "\"");
             Assert.Contains("a - b", File.ReadAllText(extracted));
             Assert.Contains("a \u2013 b", File.ReadAllText(Path.Combine(dir, "topics", "one.html")));
+        }
+
+        [Fact]
+        public void FailedCompileLeavesNoChmButItsLog()
+        {
+            string dir = NewProject();
+            Page(Path.Combine(dir, "index.html"), "</head><body>index");
+            File.WriteAllText(Path.Combine(dir, "p.hhc"), Sitemap("index.html"));
+            File.WriteAllText(Path.Combine(dir, "p.hhp"), "[OPTIONS]\nCompiled file=p.chm\nContents file=p.hhc\nDefault topic=index.html\nError log file=p.log\n[FILES]\nindex.html\nmissing.html\n");
+            // The log of a failed compile is opened in Notepad (xdg-open on Unix): here openers that do nothing.
+            string openers = ProjectFileTests.NewDir();
+            foreach (string opener in new[] { "notepad.exe", "xdg-open" }) Run("ln", "-s /bin/true \"" + Path.Combine(openers, opener) + "\"");
+            Environment.SetEnvironmentVariable("PATH", openers + ":" + Environment.GetEnvironmentVariable("PATH"));
+
+            Assert.False(new HHPCompiler(new HHPReader().Read(Path.Combine(dir, "p.hhp"))).CompileHHP());
+            Assert.False(File.Exists(Path.Combine(dir, "p.chm")));
+            Assert.Contains("missing.html does not exist", File.ReadAllText(Path.Combine(dir, "p.log")));
         }
     }
 }
