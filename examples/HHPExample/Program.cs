@@ -86,6 +86,7 @@ HHPExample options <project.hhp>               the project's options file (.hpro
 
         private static int Create(string hhpFile, string title, string language, string font)
         {
+            if (language.Length > 0 && new LcidLanguage(language).LCID == 0) { Console.WriteLine("unknown language: " + language); return 1; }
             // The .hhp template is a resource of HHPEditor; CreateNewHelpProjectFile takes it as a file.
             string template = Path.GetTempFileName();
             File.WriteAllText(template, new ResourceManager("HHPEditor.Properties.Resources", typeof(HHPCreator).Assembly).GetString("HhpTemplate"));
