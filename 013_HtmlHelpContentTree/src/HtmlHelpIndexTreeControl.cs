@@ -858,7 +858,7 @@ namespace HtmlHelpContentTree
                         if (Utils.IsTopicExist(item, htmlFile) == false)
                         {
                             // add simply a new entry
-                            title = Utils.GetTitle(htmlFile);
+                            title = Utils.GetTitle(Path.Combine(BasePath, htmlFile));
 
                             topic = new IndexTopic(title, htmlFile);
 
@@ -895,7 +895,7 @@ namespace HtmlHelpContentTree
                 item.ParentId = parent.Id;
 
             // add helphinde topic
-            string title = Utils.GetTitle(htmlFile);
+            string title = Utils.GetTitle(Path.Combine(BasePath, htmlFile));
 
             IndexTopic topic = new IndexTopic(title, htmlFile);
 

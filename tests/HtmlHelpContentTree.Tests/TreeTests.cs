@@ -296,9 +296,12 @@ namespace HtmlHelpContentTree.Tests
 		[Fact]
 		public void IndexTreeUpdatesThePageKeywords()
 		{
+			File.WriteAllText(Path.Combine(_dir, "intro.htm"), "<html><head><title>Garden Tools</title></head></html>");
 			_index.UpdateKeywords(new List<string> { "intro" }, new List<string> { "install", "start" }, "intro.htm");
 
 			Assert.Equal(new[] { "install", "start" }, _index.GetPageIndexEntries("intro.htm"));
+			// The topics take the page's title, read from the project folder.
+			Assert.Equal(new[] { "Garden Tools", "Garden Tools" }, _index.IndexItems.SelectMany(i => i.Topics).Where(t => t.HtmlFile == "intro.htm").Select(t => t.Title));
 			Assert.DoesNotContain("intro", _index.IndexItems.Select(i => i.KeyWord));
 		}
 	}
