@@ -59,9 +59,6 @@ Public Class Processor
             ' subreport names from every definition file before it can mark objects as skipped.
             Me.GetAccessObjects(accessObject)
             Me.ProcessAccessObjects(accessObject)
-            ' The group pages (Forms.htm, Reports.htm) link the pages in a plain folder too; only
-            ' their contents entries need the help project.
-            Me.CreateFilesForObjectGroups()
             If File.Exists(AppSettings.HelpProjectFile) Then
                 If AppSettings.AddHelpProvider AndAlso Not IsWeb(accessObject.CurrentProject) Then
                     ' Ids are assigned only after every object is processed. ExtractHelpContextIds
@@ -70,6 +67,7 @@ Public Class Processor
                     Me.AssignHelpContextIds()
                     Me.ProcessHelpContextIds()
                 End If
+                Me.CreateFilesForObjectGroups()
                 Me.UpdateIndexFile()
                 Me.CopyHelpFile()
             End If
