@@ -874,7 +874,7 @@ L2:
                 ' other folder is lost.
                 .WriteAttributeString("HtmlFileName", System.IO.Path.GetFileName(mstrHtmlFullPath))
             End If
-            If mintHelpContextId = -1 Then
+            If mintHelpContextId <> 0 Then
                 .WriteAttributeString("HelpContextId", mintHelpContextId)
             End If
             If mintNewHelpContextIdsCount > 0 Then
