@@ -1,6 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
-<!-- The help page of an Access form: its caption, its screenshot (with a map linking each
-     control's area to its entry) and a list of its controls, from the XML that XmlForm writes. -->
+<!-- The help page of an Access form: its caption, its screenshot (where HasMap is True, with a
+     map linking each control's area on that picture to its entry) and a list of its controls,
+     from the XML that XmlForm writes. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="html" indent="yes" encoding="utf-8"/>
 
@@ -15,12 +16,17 @@
           <p><xsl:value-of select="@Description"/></p>
         </xsl:if>
         <xsl:if test="@PicFileName">
-          <p><img src="{translate(@PicFileName, '\', '/')}" alt="{@Text}" usemap="#{@Name}_map"/></p>
-          <map name="{@Name}_map" id="{@Name}_map">
-            <xsl:for-each select="Controls//*[@HotSpot and @Name]">
-              <area shape="rect" coords="{@HotSpot}" href="#{@Name}" alt="{@Text}"/>
-            </xsl:for-each>
-          </map>
+          <p><img src="{translate(@PicFileName, '\', '/')}" alt="{@Text}">
+            <xsl:if test="@HasMap = 'True'"><xsl:attribute name="usemap">#<xsl:value-of select="@Name"/>_map</xsl:attribute></xsl:if>
+          </img></p>
+          <xsl:if test="@HasMap = 'True'">
+            <!-- The hot spots inside a tab page or subform are relative to its own picture. -->
+            <map name="{@Name}_map" id="{@Name}_map">
+              <xsl:for-each select="Controls//*[@HotSpot and @Name][not(ancestor::TabPage or ancestor::SubForm or ancestor::Subform or ancestor::SubReport or ancestor::Subreport)]">
+                <area shape="rect" coords="{@HotSpot}" href="#{@Name}" alt="{@Text}"/>
+              </xsl:for-each>
+            </map>
+          </xsl:if>
         </xsl:if>
         <xsl:if test="Controls/*">
           <h2>Controls</h2>
