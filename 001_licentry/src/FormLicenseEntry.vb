@@ -27,12 +27,10 @@ Public Class FormLicenseEntry
             Dim lic As New hgLicense.License
             lic.LicenseFile = LicenseFile
 
-            lic.SetLicense(Me.txtLicensedTo.Text, Me.txtLicensecode.Text)
-
-
             ' Returning False here keeps the dialog open, because the OK handler closes it only on
-            ' True.
-            If lic.IsLicensed(lic.Product) = False Then
+            ' True. A refused code is not stored, so an entry already in the file (a trial) does not
+            ' count for it.
+            If Not lic.SetLicense(Me.txtLicensedTo.Text, Me.txtLicensecode.Text) OrElse lic.IsLicensed(lic.Product) = False Then
                 MessageBox.Show("You don’t have a valid license - " & lic.ErrorString, lic.Program, _
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
