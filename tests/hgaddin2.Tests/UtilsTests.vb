@@ -66,6 +66,9 @@ Public Class UtilsTests
 
     <Fact>
     Public Sub LicenseEntryForm_InvalidCode_StaysOpenAndStoresNothing()
+        ' An entry for the product the code names, here an expired trial, does not make the code count.
+        Directory.CreateDirectory(Path.GetDirectoryName(LicenseFile))
+        File.WriteAllText(LicenseFile, "<licenses><license product=""" & License.ProductBrireRenAccessName & """ licensedto=""Trial Until 20-01-01"" licensecode=""expired"" /></licenses>")
         Using form As New licentry.FormLicenseEntry()
             form.Show()
             form.txtLicensedTo.Text = "Test User"

@@ -50,6 +50,8 @@ Public Class GenerateTests
     <Fact>
     Public Sub GenerateForAnExistingHelpProjectWritesPagesIndexAndIds()
         Dim db As String = SampleDatabase()
+        Dim customers As String = Path.Combine(db, "Forms", "frmCustomers.txt")
+        File.WriteAllText(customers, File.ReadAllText(customers).Replace("HelpContextId =0", "HelpContextId =500"))
         Dim root As String = Path.Combine(Path.GetDirectoryName(db), "help")
         Directory.CreateDirectory(root)
         Dim hhp As String = Path.Combine(root, "sample.hhp")
@@ -97,12 +99,16 @@ Public Class GenerateTests
         Assert.True(File.Exists(Path.Combine(root, "Reports.htm")))
         Assert.Contains("frmCustomers_frm.htm", File.ReadAllText(Path.Combine(root, "sample.hhc")))
 
-        ' Help context ids numbered in steps of 10, written back into the definitions.
-        Assert.Contains("IDH_frmCustomers_frm" & vbTab & "10", File.ReadAllText(Path.Combine(root, "sample_map.txt")))
+        ' The id in use stays; the others are numbered above it in steps of 10 and written back
+        ' into the definitions.
+        Dim map As String = File.ReadAllText(Path.Combine(root, "sample_map.txt"))
+        Assert.Contains("IDH_frmCustomers_frm" & vbTab & "500", map)
+        Assert.Contains("IDH_rptCustomerList_rpt" & vbTab & "520", map)
         Assert.Contains("IDH_rptCustomerList_rpt=rptCustomerList_rpt.htm", File.ReadAllText(Path.Combine(root, "sample_alias.txt")))
-        Dim definition As String = File.ReadAllText(Path.Combine(db, "Forms", "frmCustomers.txt"))
-        Assert.Contains("HelpContextId =10", definition)
+        Dim definition As String = File.ReadAllText(customers)
+        Assert.Contains("HelpContextId =500", definition)
         Assert.Contains("HelpFile =""sample.chm""", definition)
+        Assert.Contains("HelpContextId =520", File.ReadAllText(Path.Combine(db, "Reports", "rptCustomerList.txt")))
 
         ' Each keyword once: the page "Notes" and the text box captioned "Notes" share one entry.
         Dim index As String = File.ReadAllText(Path.Combine(root, "sample.hhk"))

@@ -56,8 +56,14 @@ Public Class XmlFormTests
         Dim xslt As New XslCompiledTransform()
         xslt.Load(Path.Combine(Path.GetDirectoryName(GetType(XmlForm).Assembly.Location), "accessform2html.xsl"))
         Dim output As New StringWriter()
-        xslt.Transform(Loaded().XmlDocument(), Nothing, output)
+        Dim form As XmlForm = Loaded()
+        form.PicFullPath = "frmA.png"
+        form.HasMap = True
+        xslt.Transform(form.XmlDocument(), Nothing, output)
         Dim html As String = output.ToString()
+        ' The picture's map holds the controls placed on it, not those of a tab page's own picture.
+        Assert.Contains("href=""#txtB""", html)
+        Assert.DoesNotContain("href=""#chkC""", html)
         Assert.Contains("<h1>Orders &amp; more</h1>", html)
         For Each name As String In {"txtB", "tab", "tab_0", "tab_1", "chkC"}
             Assert.Contains("name=""" & name & """", html)
