@@ -275,26 +275,20 @@ namespace quavitra
 
     public string[] GetFormats() { return (string[])FormatNames.Clone(); }
 
-    /// <summary>The block style of the selection by the names GetFormats gives ("" for none of them).</summary>
+    /// <summary>The block style of the selection by the names GetFormats gives ("" for none of them, or for a selection over several).</summary>
     public string FormatBlock
     {
       get
       {
-        HtmlNode b = CaretBlock();
-        for (HtmlNode p = b; p != null; p = p.ParentNode)
-        {
-          int i = Array.IndexOf(FormatTags, p.Name);
-          if (i >= 0) return FormatNames[i];
-          if (p.Name == "body" || p.Name == "td" || p.Name == "th") break;
-        }
-        return b != null && (b.Name == "body" || b.Name == "div" || b.Name == "td" || b.Name == "th") ? FormatNames[0] : string.Empty;
+        string f = BlockFormat(CaretBlock());
+        return HasSelection && SelectedBlocks(false).Any(b => BlockFormat(b) != f) ? string.Empty : f;
       }
       set
       {
         int i = Array.IndexOf(FormatNames, value ?? "");
         if (i < 0 || _caret.IsEmpty) return;
         string tag = FormatTags[i];
-        if (FormatBlock == value && !HasSelection) return;
+        if (FormatBlock == value) return;
         ChangeKeepingSelection(() =>
         {
           foreach (HtmlNode b in SelectedBlocks(true))
@@ -303,6 +297,17 @@ namespace quavitra
           }
         });
       }
+    }
+
+    private static string BlockFormat(HtmlNode b)
+    {
+      for (HtmlNode p = b; p != null; p = p.ParentNode)
+      {
+        int i = Array.IndexOf(FormatTags, p.Name);
+        if (i >= 0) return FormatNames[i];
+        if (p.Name == "body" || p.Name == "td" || p.Name == "th") break;
+      }
+      return b != null && (b.Name == "body" || b.Name == "div" || b.Name == "td" || b.Name == "th") ? FormatNames[0] : string.Empty;
     }
 
     public Font SelectionFont

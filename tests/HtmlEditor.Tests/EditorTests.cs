@@ -320,5 +320,19 @@ namespace HtmlEditor.Tests
             Assert.Contains("nowrap", saved);
             Close(editor);
         }
+
+        [Fact]
+        public void SelectAllChangesNoBlockAndAStyleFormatsEveryOne()
+        {
+            Editor editor = Open(NewPage("<h1>a</h1><h2>b</h2><p>c</p><ul><li>d</li></ul><table><tr><td>e</td></tr></table>"));
+            HtmlEditorControl design = Design(editor);
+            string before = design.GetDocumentSource();
+            Click(editor, "MenuItemEditSelectAll_Click");
+            Assert.Equal(before, design.GetDocumentSource());
+            Assert.False(design.Dirty);
+            Click(editor, "MenuItemFormatStyle3_Click");
+            Assert.Equal(5, design.GetDocumentSource().Split(new[] { "<h2>" }, StringSplitOptions.None).Length - 1);
+            Close(editor);
+        }
     }
 }
