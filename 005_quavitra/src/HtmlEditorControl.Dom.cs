@@ -312,7 +312,7 @@ namespace quavitra
     /// <summary>Sets the selection by document positions (a test and the commands use this).</summary>
     internal void Select(TextPos anchor, TextPos caret)
     {
-      _anchor = anchor; _caret = caret; _selectedElement = null;
+      _anchor = anchor; _caret = caret; _selectedElement = null; _selectedCells = null;
       OnSelectionMoved();
     }
 

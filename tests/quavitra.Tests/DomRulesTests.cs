@@ -136,6 +136,17 @@ namespace quavitra.Tests
       c.MergeCells();
       Assert.Equal("<table><tr><td rowspan=\"2\">a<br>c</td><td>b</td></tr><tr><td>d</td></tr></table>", Body(c));
     }
+
+    [Fact]
+    public void FindAfterSelectRowDeletesTheFoundCell()
+    {
+      HtmlEditorControl c = Page("<table><tr><td>a</td><td>b</td></tr><tr><td>c</td><td>d</td></tr></table>");
+      c.FindNext("a", true);
+      c.SelectRow();
+      c.FindNext("d", true);
+      c.DeleteCells();
+      Assert.Equal("<table><tr><td>a</td><td>b</td></tr><tr><td>c</td></tr></table>", Body(c));
+    }
   }
 }
 namespace quavitra.Tests
