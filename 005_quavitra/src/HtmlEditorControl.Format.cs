@@ -776,7 +776,7 @@ namespace quavitra
     {
       if (_caret.IsEmpty) return;
       string name = InputDialog.Ask(ContainerControl ?? FindForm(), "Bookmark", "Bookmark name:", "");
-      if (string.IsNullOrEmpty(name)) return;
+      if (string.IsNullOrWhiteSpace(name)) return;
       InsertBookmarkNamed(name.Trim().Replace(' ', '_'));
     }
 
