@@ -547,6 +547,7 @@ namespace HtmlEditor
         {
             // Cancel in the save prompt aborts; any other answer continues and replaces the page.
             if (RequestForSaving() == DialogResult.Cancel) return;
+            mFileName = string.Empty;   // a name left by Save As must not be loaded over the new page
             htmlEditorControl.NewPage();
             UpdateCaption();
         }
@@ -560,6 +561,7 @@ namespace HtmlEditor
 
             if (fileName == null) return;
             if (!File.Exists(fileName)) return;
+            mFileName = string.Empty;
 
             htmlEditorControl.FileName = fileName;
             // The file text goes into the code view first, and the design view is then loaded from

@@ -90,6 +90,25 @@ namespace HtmlEditor.Tests
             timer.Start();
         }
 
+        // Types a path into the next file dialog and presses its Open/Save button (Mono's file dialogs run a form of their own).
+        private static void AnswerFile(string path)
+        {
+            Timer timer = new Timer { Interval = 50 };
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    FileDialog dialog = f.GetType().GetField("owner", Any)?.GetValue(f) as FileDialog;
+                    if (dialog == null || !f.Visible) continue;
+                    timer.Stop();
+                    ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", Any).GetValue(dialog)).Text = path;
+                    ((Button)typeof(FileDialog).GetField("openSaveButton", Any).GetValue(dialog)).PerformClick();
+                    return;
+                }
+            };
+            timer.Start();
+        }
+
         [Fact]
         public void OpenTypeSaveAndReadBack()
         {
@@ -318,6 +337,22 @@ namespace HtmlEditor.Tests
             Assert.Contains("red", saved.Replace("#ff0000", "red"));
             Assert.Contains("top", saved);
             Assert.Contains("nowrap", saved);
+            Close(editor);
+        }
+
+        [Fact]
+        public void OpenAfterSaveAsShowsTheOpenedFile()
+        {
+            string a = NewPage("<p>Page A</p>");
+            string other = NewPage("<p>Other</p>");
+            Editor editor = Open(other);
+            AnswerFile(Path.Combine(Path.GetDirectoryName(other), "b.htm"));
+            Click(editor, "MenuItemFileSaveAs_Click");
+            AnswerFile(a);
+            Click(editor, "MenuItemFileOpen_Click");
+            Application.DoEvents();
+            Assert.Contains("Page A", Design(editor).GetDocumentSource());
+            Assert.Equal("HTML Editor - " + a, editor.Text);
             Close(editor);
         }
 
