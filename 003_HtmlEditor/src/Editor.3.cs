@@ -327,7 +327,7 @@ namespace HtmlEditor
             string content = string.Empty;
             HtmlDocument hDoc = Utils.LoadHtmlFile(htmlFile);
             content = hDoc.DocumentNode.WriteContentTo();
-            TidyParse.Parse(ref content, _docTypeString, AppSettings.DefaultDocType, AppSettings.DefaultUseXhtml);
+            TidyParse.Parse(ref content, DocTypeClassifier.GetDocTypeString(content), AppSettings.DefaultDocType, AppSettings.DefaultUseXhtml);
             return content;
         }
 

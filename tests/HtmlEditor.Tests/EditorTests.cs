@@ -357,6 +357,20 @@ namespace HtmlEditor.Tests
         }
 
         [Fact]
+        public void DoctypeStaysInCodeViewAndSavedFile()
+        {
+            const string doctype = "<!DOCTYPE HTML PUBLIC \"-//W3C//DTD HTML 4.01 Transitional//EN\" \"http://www.w3.org/TR/html4/loose.dtd\">";
+            string file = NewPage("<p>Hello</p>");
+            File.WriteAllText(file, doctype + "\n" + File.ReadAllText(file));
+            Editor editor = Open(file);
+            Click(editor, "MenuItemViewCode_Click");
+            Assert.StartsWith(doctype, Code(editor).Text);
+            Click(editor, "MenuItemViewDesign_Click");
+            Assert.StartsWith(doctype, Save(editor));
+            Close(editor);
+        }
+
+        [Fact]
         public void SelectAllChangesNoBlockAndAStyleFormatsEveryOne()
         {
             Editor editor = Open(NewPage("<h1>a</h1><h2>b</h2><p>c</p><ul><li>d</li></ul><table><tr><td>e</td></tr></table>"));
