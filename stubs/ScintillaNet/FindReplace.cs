@@ -191,6 +191,7 @@ namespace ScintillaNet
                     if (dlg.ShowDialog(_owner.FindForm()) != DialogResult.OK) return;
                 }
             }
+            _document.PrintController = new StandardPrintController();   // Mono's preview leaves its own on the document
             _document.Print();
         }
 
