@@ -90,6 +90,25 @@ namespace HtmlEditor.Tests
             timer.Start();
         }
 
+        // Types a path into the next file dialog and presses its Open/Save button (Mono's file dialogs run a form of their own).
+        private static void AnswerFile(string path)
+        {
+            Timer timer = new Timer { Interval = 50 };
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    FileDialog dialog = f.GetType().GetField("owner", Any)?.GetValue(f) as FileDialog;
+                    if (dialog == null || !f.Visible) continue;
+                    timer.Stop();
+                    ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", Any).GetValue(dialog)).Text = path;
+                    ((Button)typeof(FileDialog).GetField("openSaveButton", Any).GetValue(dialog)).PerformClick();
+                    return;
+                }
+            };
+            timer.Start();
+        }
+
         [Fact]
         public void OpenTypeSaveAndReadBack()
         {
@@ -318,6 +337,50 @@ namespace HtmlEditor.Tests
             Assert.Contains("red", saved.Replace("#ff0000", "red"));
             Assert.Contains("top", saved);
             Assert.Contains("nowrap", saved);
+            Close(editor);
+        }
+
+        [Fact]
+        public void OpenAfterSaveAsShowsTheOpenedFile()
+        {
+            string a = NewPage("<p>Page A</p>");
+            string other = NewPage("<p>Other</p>");
+            Editor editor = Open(other);
+            AnswerFile(Path.Combine(Path.GetDirectoryName(other), "b.htm"));
+            Click(editor, "MenuItemFileSaveAs_Click");
+            AnswerFile(a);
+            Click(editor, "MenuItemFileOpen_Click");
+            Application.DoEvents();
+            Assert.Contains("Page A", Design(editor).GetDocumentSource());
+            Assert.Equal("HTML Editor - " + a, editor.Text);
+            Close(editor);
+        }
+
+        [Fact]
+        public void DoctypeStaysInCodeViewAndSavedFile()
+        {
+            const string doctype = "<!DOCTYPE HTML PUBLIC \"-//W3C//DTD HTML 4.01 Transitional//EN\" \"http://www.w3.org/TR/html4/loose.dtd\">";
+            string file = NewPage("<p>Hello</p>");
+            File.WriteAllText(file, doctype + "\n" + File.ReadAllText(file));
+            Editor editor = Open(file);
+            Click(editor, "MenuItemViewCode_Click");
+            Assert.StartsWith(doctype, Code(editor).Text);
+            Click(editor, "MenuItemViewDesign_Click");
+            Assert.StartsWith(doctype, Save(editor));
+            Close(editor);
+        }
+
+        [Fact]
+        public void SelectAllChangesNoBlockAndAStyleFormatsEveryOne()
+        {
+            Editor editor = Open(NewPage("<h1>a</h1><h2>b</h2><p>c</p><ul><li>d</li></ul><table><tr><td>e</td></tr></table>"));
+            HtmlEditorControl design = Design(editor);
+            string before = design.GetDocumentSource();
+            Click(editor, "MenuItemEditSelectAll_Click");
+            Assert.Equal(before, design.GetDocumentSource());
+            Assert.False(design.Dirty);
+            Click(editor, "MenuItemFormatStyle3_Click");
+            Assert.Equal(5, design.GetDocumentSource().Split(new[] { "<h2>" }, StringSplitOptions.None).Length - 1);
             Close(editor);
         }
     }
