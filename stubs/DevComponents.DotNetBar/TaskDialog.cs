@@ -102,12 +102,6 @@ namespace DevComponents.DotNetBar
                 _commandBox.Margin = new Padding(0, 10, 0, 0);
                 layout.Controls.Add(_commandBox, 1, row++);
             }
-            if (!string.IsNullOrEmpty(info.FooterText))
-            {
-                Label footer = NewLabel(TaskDialog.MarkupToText(info.FooterText));
-                footer.Margin = new Padding(0, 10, 0, 0);
-                layout.Controls.Add(footer, 1, row++);
-            }
 
             FlowLayoutPanel buttons = new FlowLayoutPanel();
             buttons.AutoSize = true;

@@ -66,18 +66,10 @@ namespace Microsoft.Office.Interop.Access
             _main.DatabaseOpened();
         }
 
-        /// <summary>Writes an object's definition to a file, as LoadFromText reads it.</summary>
+        /// <summary>Writes an object's definition to a file.</summary>
         public void SaveAsText(AcObjectType ObjectType, string ObjectName, string FileName)
         {
             File.Copy(DefinitionFile(ObjectType, ObjectName), FileName, true);
-        }
-
-        public void LoadFromText(AcObjectType ObjectType, string ObjectName, string FileName)
-        {
-            DefinitionNode.Load(FileName);
-            string target = Path.Combine(Project().FullName, Folder(ObjectType), ObjectName + ".txt");
-            Directory.CreateDirectory(Path.GetDirectoryName(target));
-            File.Copy(FileName, target, true);
         }
 
         internal _CurrentProject Project()

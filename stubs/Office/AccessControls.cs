@@ -152,7 +152,6 @@ namespace Microsoft.Office.Interop.Access
 
     public class TextBox : Control
     {
-        public string ControlSource { get { return Def.Text("ControlSource"); } }
         public object Value { get { return View != null ? View.Text : Def.Text("DefaultValue"); } set { if (View != null) View.Text = Convert.ToString(value); } }
     }
 
@@ -172,10 +171,7 @@ namespace Microsoft.Office.Interop.Access
         public object Value { get { var b = View as WF.CheckBox; return b != null && b.Checked; } }
     }
 
-    public class OptionButton : Control
-    {
-        public int OptionValue { get { return Def.Int("OptionValue"); } }
-    }
+    public class OptionButton : Control { }
 
     public class OptionGroup : Control
     {
@@ -184,14 +180,10 @@ namespace Microsoft.Office.Interop.Access
 
     public class ComboBox : Control
     {
-        public string RowSource { get { return Def.Text("RowSource"); } }
         public object Value { get { return View != null ? View.Text : null; } }
     }
 
-    public class ListBox : Control
-    {
-        public string RowSource { get { return Def.Text("RowSource"); } }
-    }
+    public class ListBox : Control { }
 
     public class Rectangle : Control { }
     public class Line : Control { }
@@ -282,7 +274,6 @@ namespace Microsoft.Office.Interop.Access
     public class Page : Control
     {
         public string Caption { get { return Def.Text("Caption"); } }
-        public int PageIndex { get { var t = ParentObject as TabControl; return t == null ? 0 : t.Inner.OfType<Page>().ToList().IndexOf(this); } }
 
         /// <summary>The page area: from the definition, else where the tab control shows it.</summary>
         public override int Left { get { return Def.Has("Left") ? Def.Int("Left") : Area().X; } }

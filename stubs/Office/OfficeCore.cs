@@ -211,7 +211,6 @@ namespace Microsoft.Office.Core
         public MsoButtonStyle Style { get; set; }
         /// <summary>msoButtonDown (-1) when the menu item is checked, else msoButtonUp (0).</summary>
         public int State { get { return Item.Checked ? -1 : 0; } set { Item.Checked = value != 0; } }
-        public int FaceId { get; set; }
         public stdole.IPictureDisp Picture { get; set; }
         public stdole.IPictureDisp Mask { get; set; }
 

@@ -65,19 +65,11 @@ namespace Win32
             return previous;
         }
 
-        /// <summary>RASTERCAPS (38): no palette; SIZEPALETTE (104): 0; BITSPIXEL (12): 24;
-        /// HORZRES (8) / VERTRES (10): screen size; LOGPIXELSX/Y (88/90): 96.</summary>
+        /// <summary>RASTERCAPS (38) and SIZEPALETTE (104), the two the add-in asks for, are 0:
+        /// the screen has no palette.</summary>
         public static int GetDeviceCaps(IntPtr hdc, int nIndex)
         {
-            switch (nIndex)
-            {
-                case 8: return Screen.PrimaryScreen.Bounds.Width;
-                case 10: return Screen.PrimaryScreen.Bounds.Height;
-                case 12: return 24;
-                case 88:
-                case 90: return 96;
-                default: return 0;
-            }
+            return 0;
         }
 
         public static int GetSystemPaletteEntries(IntPtr hdc, int iStartIndex, int nEntries, ref PALETTEENTRY lppe)
