@@ -689,14 +689,6 @@ namespace ARMSoft.FlexibleTreeView
 				return content ?? new Part { Kind = PartKind.Content };
 			}
 		}
-
-		/// <summary>The client rectangle of a node's row (Rectangle.Empty when not shown).</summary>
-		internal Rectangle GetRowBounds(Node node)
-		{
-			EnsureLayout();
-			if (!_rowOf.TryGetValue(node, out int i)) return Rectangle.Empty;
-			return new Rectangle(0, RowY(_rows[i]), ViewWidth, _rows[i].Height);
-		}
 		#endregion
 
 		#region Painting
@@ -1136,9 +1128,6 @@ namespace ARMSoft.FlexibleTreeView
 			_popup.Show(this, location);
 			if (container.AutoFocus) content.Focus();
 		}
-
-		/// <summary>The popup shown by NodePopupContainer.Popup, or null.</summary>
-		internal ToolStripDropDown PopupWindow { get { return _popup; } }
 		#endregion
 
 		#region Drag and drop
@@ -1284,56 +1273,6 @@ namespace ARMSoft.FlexibleTreeView
 			}
 			finally { EndUpdate(); }
 		}
-
-		/// <summary>Runs a drop as a mouse drop at the middle-left of the target row would: DragOver
-		/// (default effect, handlers), then, unless the effect is None, the tree's own move and
-		/// DragDrop. For tests of the callers' drop handlers. Returns the effect.</summary>
-		internal DragDropEffects SimulateDrop(IDataObject data, Node target, eDropPosition position, DragDropEffects allowed)
-		{
-			DragDropState.IsDragging = true;
-			DragDropState.TargetNode = target;
-			DragDropState.Position = target == null ? eDropPosition.Inside : position;
-			DragDropState.RealTargetNode = target == null ? null
-				: (position == eDropPosition.Before || position == eDropPosition.After) ? target.Parent : target;
-			Point screen = IsHandleCreated ? PointToScreen(Point.Empty) : Point.Empty;
-			DragEventArgs over = new DragEventArgs(data, 0, screen.X, screen.Y, allowed, DefaultEffect(data, allowed));
-			base.OnDragOver(over);
-			if (over.Effect == DragDropEffects.None) { DragDropState.IsDragging = false; return DragDropEffects.None; }
-			DragEventArgs drop = new DragEventArgs(data, 0, screen.X, screen.Y, allowed, over.Effect);
-			try
-			{
-				DragDropContent content = data.GetData(typeof(DragDropContent)) as DragDropContent;
-				if (content != null && content.Treeview == this && over.Effect == DragDropEffects.Move && DragDropOptions.DropAction == eDropAction.Move)
-					MoveNodes(content.Nodes, target, DragDropState.Position);
-				base.OnDragDrop(drop);
-			}
-			finally { DragDropState.IsDragging = false; }
-			return over.Effect;
-		}
-
-		/// <summary>Test hooks: a mouse press, a double click (MouseDoubleClick then DoubleClick) and a
-		/// key press (KeyDown then KeyUp) at client point p, run as the real ones are.</summary>
-		internal void SimulateMouseDown(MouseButtons button, Point p)
-		{
-			OnMouseDown(new MouseEventArgs(button, 1, p.X, p.Y, 0));
-			OnMouseUp(new MouseEventArgs(button, 1, p.X, p.Y, 0));
-		}
-
-		internal void SimulateDoubleClick(Point p)
-		{
-			SimulateMouseDown(MouseButtons.Left, p);
-			OnMouseDoubleClick(new MouseEventArgs(MouseButtons.Left, 2, p.X, p.Y, 0));
-			OnDoubleClick(EventArgs.Empty);
-		}
-
-		internal void SimulateKey(Keys keyData)
-		{
-			OnKeyDown(new KeyEventArgs(keyData));
-			OnKeyUp(new KeyEventArgs(keyData));
-		}
-
-		/// <summary>The data object a drag of these nodes carries (CreateDragDataObject).</summary>
-		internal DataObject GetDragData(List<Node> nodes) { return CreateDragDataObject(nodes, DragDropEffects.Move | DragDropEffects.Copy); }
 		#endregion
 
 		protected override void Dispose(bool disposing)

@@ -9,6 +9,7 @@ using ARMSoft.FlexibleTreeView.Data.Nodes;
 using ARMSoft.FlexibleTreeView.Nodes;
 using HtmlHelpContentTree;
 using Xunit;
+using static TestInput.TreeInput;
 
 namespace HtmlHelpContentTree.Tests
 {
@@ -150,8 +151,8 @@ namespace HtmlHelpContentTree.Tests
 		{
 			TOCItem opened = null;
 			_toc.OpenHtmlPage += (s, e) => opened = (TOCItem)s;
-			Rectangle row = _toc.ftvContentTree.GetRowBounds(Find(_toc.ftvContentTree, "Usage"));
-			_toc.ftvContentTree.SimulateDoubleClick(new Point(row.X + 40, row.Y + row.Height / 2));
+			Rectangle row = Row(_toc.ftvContentTree, Find(_toc.ftvContentTree, "Usage"));
+			DoubleClick(_toc.ftvContentTree, new Point(row.X + 40, row.Y + row.Height / 2));
 			Assert.Equal("usage.htm", opened.HtmlFile);
 		}
 
@@ -184,7 +185,7 @@ namespace HtmlHelpContentTree.Tests
 			folder.Nodes.Add(page);
 			File.WriteAllText(Path.Combine(_dir, "spare.htm"), "<html><body><h1>Spare page</h1></body></html>");
 
-			_toc.ftvContentTree.SimulateDrop(explorer.GetDragData(new List<Node> { page }), Find(_toc.ftvContentTree, "Details"), eDropPosition.After, DragDropEffects.Copy);
+			Drop(_toc.ftvContentTree, DragData(explorer, page), Find(_toc.ftvContentTree, "Details"), eDropPosition.After, DragDropEffects.Copy);
 
 			Assert.Equal("Setup,Details,Spare page", string.Join(",", Find(_toc.ftvContentTree, "Intro & more").Nodes.Select(n => n.Text)));
 			Assert.Equal("spare.htm", _toc.TOCItems.Single(t => t.Name == "Spare page").Local);
@@ -197,7 +198,7 @@ namespace HtmlHelpContentTree.Tests
 			_toc.NodeEdited += (s, e) => edited = true;
 			Find(_toc.ftvContentTree, "Usage").Select();
 			Answer<NewPageForm>(f => { f.EditTextTitle = "Using it"; Click(f, "btnOK"); });
-			_toc.ftvContentTree.SimulateKey(Keys.F2);
+			Key(_toc.ftvContentTree, Keys.F2);
 
 			Assert.True(edited);
 			Assert.Equal("Using it", _toc.TOCItems[3].Name);
@@ -219,7 +220,7 @@ namespace HtmlHelpContentTree.Tests
 		{
 			FlexibleTreeView tree = _toc.ftvContentTree;
 			Node usage = Find(tree, "Usage");
-			tree.SimulateDrop(tree.GetDragData(new List<Node> { usage }), Find(tree, "Setup"), eDropPosition.Before, DragDropEffects.Move);
+			Drop(tree, DragData(tree, usage), Find(tree, "Setup"), eDropPosition.Before, DragDropEffects.Move);
 
 			string saved = Path.Combine(_dir, "saved.hhc");
 			_toc.WriteHHC(saved);
@@ -231,9 +232,9 @@ namespace HtmlHelpContentTree.Tests
 		{
 			IndexTopic opened = null;
 			_index.OpenHtmlPage += (s, e) => opened = (IndexTopic)s;
-			Rectangle row = _index.IndexTree.GetRowBounds(Find(_index.IndexTree, "install"));
+			Rectangle row = Row(_index.IndexTree, Find(_index.IndexTree, "install"));
 			Answer<SelectForm>(f => { ((ListBox)f.Controls.Find("lstTopics", true)[0]).SelectedIndex = 1; Click(f, "btnOK"); });
-			_index.IndexTree.SimulateDoubleClick(new Point(row.X + 20, row.Y + row.Height / 2));
+			DoubleClick(_index.IndexTree, new Point(row.X + 20, row.Y + row.Height / 2));
 
 			Assert.Equal("faq.htm", opened.HtmlFile);
 		}
@@ -258,7 +259,7 @@ namespace HtmlHelpContentTree.Tests
 		{
 			Find(_index.IndexTree, "setup").Select();
 			Answer<KeywordForm>(f => { f.Controls.Find("txtKeyword", true)[0].Text = "setting up"; Click(f, "btnOK"); });
-			_index.IndexTree.SimulateKey(Keys.F2);
+			Key(_index.IndexTree, Keys.F2);
 
 			Assert.Equal("setting up", _index.IndexTree.Nodes[0].Text);
 			Assert.Equal("setting up", _index.IndexItems[0].KeyWord);
@@ -286,7 +287,7 @@ namespace HtmlHelpContentTree.Tests
 		public void IndexTreeTakesDroppedTextAsAKeywordOfTheCurrentPage()
 		{
 			_index.TextDragOver += delegate { _index.AllowTextDrop = true; _index.CurrentPage = "usage.htm"; };
-			DragDropEffects effect = _index.IndexTree.SimulateDrop(new DataObject(DataFormats.Text, "how to"), Find(_index.IndexTree, "intro"), eDropPosition.Before, DragDropEffects.Copy);
+			DragDropEffects effect = Drop(_index.IndexTree, new DataObject(DataFormats.Text, "how to"), Find(_index.IndexTree, "intro"), eDropPosition.Before, DragDropEffects.Copy);
 
 			Assert.Equal(DragDropEffects.Copy, effect);
 			Assert.Equal("setup,install,how to,intro", string.Join(",", _index.IndexTree.Nodes.Select(n => n.Text)));

@@ -11,6 +11,7 @@ using ARMSoft.FlexibleTreeView.NodeControls;
 using ARMSoft.FlexibleTreeView.Nodes;
 using MultimediaExplorer;
 using Xunit;
+using static TestInput.TreeInput;
 
 namespace MultimediaExplorer.Tests
 {
@@ -65,12 +66,12 @@ namespace MultimediaExplorer.Tests
 
 		static string Names(Node parent) { return string.Join(",", parent.Nodes.Select(n => n.Text)); }
 
-		Point At(Node node) { Rectangle r = Tree.GetRowBounds(node); return new Point(40 + node.Level * 16, r.Top + 6); }
+		Point At(Node node) { return new Point(40 + node.Level * 16, Row(Tree, node).Top + 6); }
 
 		/// <summary>Right-clicks the node (the context menu opens) and returns the menu item.</summary>
 		ToolStripItem Menu(string node, string item)
 		{
-			Tree.SimulateMouseDown(MouseButtons.Right, At(Find(node)));
+			MouseClick(Tree, MouseButtons.Right, At(Find(node)));
 			ContextMenuStrip menu = (ContextMenuStrip)typeof(MultimediaExplorerControl).GetField("contextMenu", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_ex);
 			menu.Close();
 			return menu.Items.Cast<ToolStripItem>().First(i => i.Text.Replace("&", "") == item);
@@ -127,7 +128,7 @@ namespace MultimediaExplorer.Tests
 			Assert.Equal(_dir, root.Text);
 			Assert.Equal("images,pages,data.zip,help.hhp,intro.htm,notes.txt", Names(root));
 			Node images = Find("images");
-			Tree.SimulateMouseDown(MouseButtons.Left, new Point(10 + images.Level * 16, At(images).Y));
+			MouseClick(Tree, MouseButtons.Left, new Point(10 + images.Level * 16, At(images).Y));
 			Assert.True(images.Expanded);
 			Assert.Equal("photo.jpg", Names(images));
 		}
@@ -146,9 +147,9 @@ namespace MultimediaExplorer.Tests
 			Assert.NotNull(((NodeWithImage)zip).Image);
 			BaseTextControl size = Tree.NodeControls.OfType<NodeNumeric>().First();
 			BaseTextControl date = Tree.NodeControls.OfType<NodeDateTime>().First();
-			Assert.Equal("4 Kb", Tree.GetNodeControlText(size, zip));
-			Assert.Equal("", Tree.GetNodeControlText(size, Find("images")));
-			Assert.Equal(File.GetLastWriteTime(Path.Combine(_dir, "data.zip")).ToString("g"), Tree.GetNodeControlText(date, zip));
+			Assert.Equal("4 Kb", Call(Tree, "GetNodeControlText", size, zip));
+			Assert.Equal("", Call(Tree, "GetNodeControlText", size, Find("images")));
+			Assert.Equal(File.GetLastWriteTime(Path.Combine(_dir, "data.zip")).ToString("g"), Call(Tree, "GetNodeControlText", date, zip));
 		}
 
 		[Fact]
@@ -157,7 +158,7 @@ namespace MultimediaExplorer.Tests
 			Find("images").Expanded = true;
 			Node photo = Find("photo.jpg");
 			NodeExpandablePanel panel = Tree.NodeControls.OfType<NodeExpandablePanel>().First();
-			Size area = Tree.GetCustomAreaSize(panel, photo);
+			Size area = (Size)Call(Tree, "GetCustomAreaSize", panel, photo);
 			Assert.True(area.Width > 170 && area.Height >= 115);
 			string exif = Exif.Instance.GetImageExifInfo(((ImageFileNode)photo).ImageFile);
 			Assert.Equal("Equipment manufacturer: Acme\r\nCamera model: X100\r\nWidth: 60\r\nHeight: 40\r\n".Replace("\r\n", Environment.NewLine), exif);
@@ -179,7 +180,7 @@ namespace MultimediaExplorer.Tests
 		{
 			object opened = null;
 			_ex.OpenHtmlPage += (s, e) => opened = s;
-			Tree.SimulateDoubleClick(At(Find("intro.htm")));
+			DoubleClick(Tree, At(Find("intro.htm")));
 			Assert.Equal(Path.Combine(_dir, "intro.htm"), opened);
 		}
 
@@ -195,10 +196,12 @@ namespace MultimediaExplorer.Tests
 		public void PreviewShowsThePageInThePopup()
 		{
 			Click("intro.htm", "Preview");
-			Assert.True(Tree.PopupWindow.Visible);
-			quavitra.HtmlEditorControl editor = All(Tree.PopupWindow).OfType<quavitra.HtmlEditorControl>().First();
+			Control panel = ((ControlContainer)typeof(MultimediaExplorerControl).GetField("ContextPopup", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_ex)).Control;
+			ToolStripDropDown popup = (ToolStripDropDown)panel.Parent;
+			Assert.True(popup.Visible);
+			quavitra.HtmlEditorControl editor = All(popup).OfType<quavitra.HtmlEditorControl>().First();
 			Assert.Equal(Path.Combine(_dir, "intro.htm"), editor.FileName);
-			Tree.PopupWindow.Close();
+			popup.Close();
 		}
 
 		[Fact]
@@ -245,12 +248,12 @@ namespace MultimediaExplorer.Tests
 		{
 			bool moved = false;
 			_ex.FileMoved += delegate { moved = true; };
-			Tree.SimulateMouseDown(MouseButtons.Left, At(Find("intro.htm")));
+			MouseClick(Tree, MouseButtons.Left, At(Find("intro.htm")));
 			Answer(null, "welcome.htm");
 			Timer next = new Timer { Interval = 400 };
 			next.Tick += delegate { next.Dispose(); Answer("Yes"); };
 			next.Start();
-			Tree.SimulateKey(Keys.F2);
+			Key(Tree, Keys.F2);
 			Assert.True(moved);
 			Assert.Equal(Path.Combine(_dir, "intro.htm"), _ex.OldFileName);
 			Assert.Equal(Path.Combine(_dir, "welcome.htm"), _ex.NewFileName);
@@ -262,9 +265,9 @@ namespace MultimediaExplorer.Tests
 		{
 			Node notes = Find("notes.txt");
 			Answer("No");
-			Tree.SimulateDrop(Tree.GetDragData(new List<Node> { notes }), Find("images"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy);
+			Drop(Tree, DragData(Tree, notes), Find("images"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy);
 			Assert.True(File.Exists(Path.Combine(_dir, "images", "notes.txt")));
-			Assert.Equal(DragDropEffects.None, Tree.SimulateDrop(Tree.GetDragData(new List<Node> { Find("data.zip") }), Find("help.hhp"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy));
+			Assert.Equal(DragDropEffects.None, Drop(Tree, DragData(Tree, Find("data.zip")), Find("help.hhp"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy));
 		}
 
 		[Fact]
