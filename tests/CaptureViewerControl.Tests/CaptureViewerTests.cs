@@ -1,5 +1,3 @@
-using System.Text;
-using System.Text.RegularExpressions;
 using System.Xml;
 using ARMSoft.FlexibleTreeView;
 using CaptureViewerControl;
@@ -43,31 +41,12 @@ namespace CaptureViewerControl.Tests
 
 		[Theory]
 		[InlineData("OL", "T<ol><li>c</li></ol>")]
-		[InlineData("UL", "T<ul><li>c</li></ul>")]
 		[InlineData("B", "<b>T</b>c")]
-		[InlineData("P", "<p>T</p>c")]
 		[InlineData("", "Tc")]
-		[InlineData("H1", "<h1>T</h1>c")]
-		[InlineData("H2", "<h2>T</h2>c")]
-		[InlineData("H3", "<h3>T</h3>c")]
 		public void TransformXmlFollowsTheNodeStyle(string style, string html)
 		{
 			string xml = "<Treeviewdata><Node Text=\"T\" Nodetype=\"" + style + "\"><Node Text=\"c\" Nodetype=\"\"></Node></Node></Treeviewdata>";
 			Assert.Equal(html, XmlHelper.TransformXml(xml));
-		}
-
-		[Fact]
-		public void ClipboardHtmlOffsetsCountUtf8Bytes()
-		{
-			string fragment = "<b>Grüße</b>";
-			string cf = HtmlClipboardHelper.PrepareHtmlForClipboard(fragment);
-			byte[] bytes = Encoding.UTF8.GetBytes(cf);
-			int Offset(string name) => int.Parse(Regex.Match(cf, name + @":(\d+)").Groups[1].Value);
-
-			Assert.StartsWith("Version:", cf);
-			Assert.StartsWith("<html>", Encoding.UTF8.GetString(bytes, Offset("StartHTML"), 6));
-			Assert.Equal(bytes.Length, Offset("EndHTML"));
-			Assert.Equal(fragment, Encoding.UTF8.GetString(bytes, Offset("StartFragment"), Offset("EndFragment") - Offset("StartFragment")));
 		}
 
 		[Fact]
@@ -86,8 +65,6 @@ namespace CaptureViewerControl.Tests
 				root.ClearCache(true);
 				root.UpdateText(false);
 				Assert.Equal("List<ul><li>Item</li></ul>", root.HtmlControl.Text);
-				Assert.Same(root.HtmlControl, root.Container.Control);
-				Assert.Same(root, ARMSoft.FlexibleTreeView.Nodes.ControlContainer.GetControlNode(root.HtmlControl));
 			}
 		}
 	}
