@@ -10,7 +10,6 @@ Public NotInheritable Class Utils
     Private Const BRIREREN As String = "BrireRen"
     Private Const BRIREREN_LICENSES As String = "brireren_licenses.xml"
     Private Const HELP_EDITOR_LOCATION As String = "HelpEditorLocation.txt"
-    Private Const LICENTRY As String = "licentry.exe"
 
     Private Sub New()
     End Sub
@@ -124,39 +123,17 @@ Public NotInheritable Class Utils
 
     ''' <summary>
     ''' True when program is licensed, or in its trial, by the per-user licence file; a first run
-    ''' starts the trial. Otherwise tells the user why, offers the licence entry and checks again.
+    ''' starts the trial. Otherwise tells the user why.
     ''' </summary>
     Public Shared Function CheckLicense(ByVal program As String) As Boolean
         Dim lic As New hgLicense.License
-        If Not lic.Programs().ContainsKey(program) Then
-            MessageBox.Show("You don't have a valid license - unknown program " & program, BRIREREN, _
-                            MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
-        End If
         lic.LicenseFile = LicenseFile
         lic.Program = program
         If lic.LicensedProduct().Length > 0 Then
             Return True
         End If
-
-        Dim sLicentry As String = Path.Combine(Hgaddin2Path, LICENTRY)
-        Dim sMessage As String = "You don't have a valid license - " & lic.ErrorString
-        If Not File.Exists(sLicentry) Then
-            MessageBox.Show(sMessage, program, MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
-        End If
-        If MessageBox.Show(sMessage & Environment.NewLine & "Do you want to enter a license code now?", program, _
-                           MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then
-            Return False
-        End If
-        Using proc As Process = Process.Start(sLicentry)
-            proc.WaitForExit()
-        End Using
-
-        lic = New hgLicense.License
-        lic.LicenseFile = LicenseFile
-        lic.Program = program
-        Return lic.LicensedProduct().Length > 0
+        MessageBox.Show("You don't have a valid license - " & lic.ErrorString, program, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return False
     End Function
 
 End Class

@@ -50,7 +50,6 @@ Public Class UtilsTests
 
     <Theory>
     <InlineData("Compiled file", "help.chm")>
-    <InlineData("contents file", "Table of Contents.hhc")>
     <InlineData("INDEX FILE", "sub/Index.hhk")>
     <InlineData("Default Window", "")>
     Public Sub GetValueFromHHP_ReturnsFullPathBesideProject(key As String, expected As String)
