@@ -3,6 +3,7 @@
 using System;
 using System.Drawing;
 using System.Runtime.CompilerServices;
+using DevComponents.DotNetBar;
 
 
 

@@ -1,4 +1,4 @@
-// Example for 012 HHPEditor: one verb per job (JOBS.md 18-23).
+// Example for 012 HHPEditor: one verb per job (read, write, create, compile, language and font lookups, options).
 using System;
 using System.Collections;
 using System.Drawing;

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports Access = Microsoft.Office.Interop.Access
 
 ''' <summary>
-''' The add-in loaded by the Access stand-in as Office loads it (JOBS 13, 14).
+''' The add-in loaded by the Access stand-in as Office loads it: the BrireRen button on Tools and what it refuses.
 ''' </summary>
 Public Class ConnectTests
 

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports Access = Microsoft.Office.Interop.Access
 
 ''' <summary>
-''' Generate (JOBS 16) run on the sample database through the Access stand-in: the add-in
+''' Generate run on the sample database through the Access stand-in: the add-in
 ''' connected as Office connects it, the choices of the start dialog set as it sets them, then
 ''' Processor.Start as the dialog's OK starts it.
 ''' </summary>
