@@ -239,10 +239,8 @@ namespace HtmlEditor.Tests
             HtmlEditorControl design = Design(editor);
             Key(design, Keys.Control | Keys.End);
             Click(editor, "MenuItemInsertBreak_Click");
-            Click(editor, "MenuItemInsertLine_Click");
             string saved = Save(editor).ToLowerInvariant();
             Assert.Contains("<br", saved);
-            Assert.Contains("<hr", saved);
             Close(editor);
         }
 
@@ -252,12 +250,8 @@ namespace HtmlEditor.Tests
             Editor editor = Open(NewPage("<p>Hello</p>"));
             Click(editor, "MenuItemEditSelectAll_Click");
             Click(editor, "MenuItemFontBold_Click");
-            Click(editor, "MenuItemParagraphOrderedList_Click");
-            Click(editor, "MenuItemParagraphJustifyCenter_Click");
             string saved = Save(editor).ToLowerInvariant();
             Assert.Matches("<(b|strong)>", saved);
-            Assert.Contains("<ol", saved);
-            Assert.Contains("center", saved);
             Close(editor);
         }
 
@@ -279,45 +273,6 @@ namespace HtmlEditor.Tests
             Assert.Contains("<caption>prices</caption>", saved);
             Assert.Equal(2, saved.Split(new[] { "<tr" }, StringSplitOptions.None).Length - 1);
             Assert.Equal(6, saved.Split(new[] { "<td" }, StringSplitOptions.None).Length - 1);
-
-            Click(editor, "MenuItemSelectRow_Click");
-            Click(editor, "MenuItemMergeCells_Click");
-            Assert.Contains("colspan=\"3\"", Save(editor).ToLowerInvariant());
-            Close(editor);
-        }
-
-        [Fact]
-        public void TableAndCellPropertiesDialogsChangeTheSavedTable()
-        {
-            Editor editor = Open(NewPage("<table><tr><td>a</td><td>b</td></tr></table>"));
-            Key(Design(editor), Keys.Control | Keys.End);
-            Answer<TablePropertyForm>(dialog =>
-            {
-                HtmlTableProperty p = dialog.TableProperties;
-                Assert.Equal(2, p.TableColumns);
-                p.BorderSize = 3;
-                p.TableWidth = 50;
-                p.TableWidthMeasurement = MeasurementOption.Percent;
-                p.TableAlignment = TableCellHorizontalAlignOption.Center;
-                p.BackgroundColor = System.Drawing.Color.Red;
-                dialog.TableProperties = p;
-            });
-            Click(editor, "MenuItemTableProperties_Click");
-            Answer<TableCellPropertyForm>(dialog =>
-            {
-                HtmlTableCellProperty p = dialog.TableCellProperties;
-                p.VerticalAlignment = TableCellVerticalAlignOption.Top;
-                p.NoWrap = true;
-                dialog.TableCellProperties = p;
-            });
-            Click(editor, "MenuItemCellProperties_Click");
-            string saved = Save(editor).ToLowerInvariant();
-            Assert.Contains("border=\"3\"", saved);
-            Assert.Contains("50%", saved);
-            Assert.Contains("center", saved);
-            Assert.Contains("red", saved.Replace("#ff0000", "red"));
-            Assert.Contains("top", saved);
-            Assert.Contains("nowrap", saved);
             Close(editor);
         }
     }

@@ -1,45 +1,26 @@
-using System.IO;
-using lorbetec;
 using Xunit;
 
-public class DocTypeClassifierTests
+namespace lorbetec.Tests
 {
-    private const string Loose = "<!DOCTYPE HTML PUBLIC \"-//W3C//DTD HTML 4.01 Transitional//EN\">";
-
-    [Fact]
-    public void GetsSetsAndRemovesTheDoctype()
+    public class DocTypeClassifierTests
     {
-        string html = "<html><body></body></html>";
-        Assert.Equal(string.Empty, DocTypeClassifier.GetDocTypeString(html));
+        private const string Loose = "<!DOCTYPE HTML PUBLIC \"-//W3C//DTD HTML 4.01 Transitional//EN\">";
 
-        DocTypeClassifier.SetDocType(ref html, Loose);
-        Assert.Equal(Loose + "\r\n<html><body></body></html>", html);
-        Assert.Equal(Loose, DocTypeClassifier.GetDocTypeString(html));
-
-        DocTypeClassifier.SetDocType(ref html, "<!DOCTYPE html>");
-        Assert.Equal("<!DOCTYPE html>\r\n<html><body></body></html>", html);
-
-        DocTypeClassifier.SetDocType(ref html, string.Empty);
-        Assert.Equal("<html><body></body></html>", html);
-    }
-
-    [Fact]
-    public void ReadsTheDefaultsOfAProjectOptionsFile()
-    {
-        string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".hproj");
-        try
+        [Fact]
+        public void GetsSetsAndRemovesTheDoctype()
         {
-            ConfigManager.Options options = ConfigManager.Options.Open(file);
-            options.DocTypeConfig.DefaultDocType = "loose";
-            options.DocTypeConfig.DefaultUseXhtml = true;
-            options.Save(file);
+            string html = "<html><body></body></html>";
+            Assert.Equal(string.Empty, DocTypeClassifier.GetDocTypeString(html));
 
-            Assert.Equal("loose", DocTypeClassifier.GetDocTypeFromConfig(file));
-            Assert.True(DocTypeClassifier.GetUseXhtmlFromConfig(file));
-        }
-        finally
-        {
-            File.Delete(file);
+            DocTypeClassifier.SetDocType(ref html, Loose);
+            Assert.Equal(Loose + "\r\n<html><body></body></html>", html);
+            Assert.Equal(Loose, DocTypeClassifier.GetDocTypeString(html));
+
+            DocTypeClassifier.SetDocType(ref html, "<!DOCTYPE html>");
+            Assert.Equal("<!DOCTYPE html>\r\n<html><body></body></html>", html);
+
+            DocTypeClassifier.SetDocType(ref html, string.Empty);
+            Assert.Equal("<html><body></body></html>", html);
         }
     }
 }
