@@ -1,6 +1,5 @@
 using System.Xml;
 using ARMSoft.FlexibleTreeView;
-using CaptureViewerControl;
 using Xunit;
 
 namespace CaptureViewerControl.Tests

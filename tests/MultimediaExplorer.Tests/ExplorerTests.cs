@@ -196,8 +196,7 @@ namespace MultimediaExplorer.Tests
 		public void PreviewShowsThePageInThePopup()
 		{
 			Click("intro.htm", "Preview");
-			Control panel = ((ControlContainer)typeof(MultimediaExplorerControl).GetField("ContextPopup", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_ex)).Control;
-			ToolStripDropDown popup = (ToolStripDropDown)panel.Parent;
+			ToolStripDropDown popup = (ToolStripDropDown)((ControlContainer)typeof(MultimediaExplorerControl).GetField("ContextPopup", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_ex)).Control.Parent;
 			Assert.True(popup.Visible);
 			quavitra.HtmlEditorControl editor = All(popup).OfType<quavitra.HtmlEditorControl>().First();
 			Assert.Equal(Path.Combine(_dir, "intro.htm"), editor.FileName);
