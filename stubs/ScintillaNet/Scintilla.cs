@@ -107,6 +107,7 @@ namespace ScintillaNet
             _internal = true;
             try
             {
+                Select(0, 0);   // Mono's TextBox fails when its old selection outlives the old text
                 base.Text = text;
                 _foldMap = null;
                 Select(Math.Min(Math.Max(caret, 0), base.Text.Length), 0);
