@@ -158,7 +158,7 @@ namespace ScintillaNet
         private readonly Scintilla _owner;
         private readonly PrintDocument _document = new PrintDocument();
         private string[] _lines;
-        private int _next;
+        private int _next, _column;
 
         internal Printing(Scintilla owner)
         {
@@ -166,7 +166,7 @@ namespace ScintillaNet
             _document.BeginPrint += delegate
             {
                 _lines = _owner.Text.Replace("\r\n", "\n").Split('\n');
-                _next = 0;
+                _next = _column = 0;
             };
             _document.PrintPage += PrintPage;
         }
@@ -206,18 +206,31 @@ namespace ScintillaNet
 
         private void PrintPage(object sender, PrintPageEventArgs e)
         {
-            Rectangle area = e.MarginBounds;
+            // Mono's printer (not its preview) draws text in points whatever the page unit: there
+            // the page is drawn in points, its margins converted from hundredths of an inch.
+            RectangleF area = e.MarginBounds;
+            if (!_document.PrintController.IsPreview)
+            {
+                e.Graphics.PageUnit = GraphicsUnit.Point;
+                area = new RectangleF(area.X * 0.72F, area.Y * 0.72F, area.Width * 0.72F, area.Height * 0.72F);
+            }
             float y = area.Top;
             using (var font = new Font(_owner.Font.FontFamily, 9F))
             {
+                // Mono neither wraps nor measures a line to the width: a line is cut into pieces of
+                // as many characters as fit at the width of an M, each printed on a line of its own.
+                float height = e.Graphics.MeasureString("M", font).Height;
+                float charWidth = e.Graphics.MeasureString(new string('M', 100), font, PointF.Empty, StringFormat.GenericTypographic).Width / 100;
+                int perLine = Math.Max(1, (int)(area.Width / charWidth));
                 while (_next < _lines.Length)
                 {
-                    string line = _lines[_next].Length == 0 ? " " : _lines[_next].Replace("\t", "    ");
-                    SizeF size = e.Graphics.MeasureString(line, font, area.Width);
-                    if (y + size.Height > area.Bottom && y > area.Top) break;
-                    e.Graphics.DrawString(line, font, Brushes.Black, new RectangleF(area.Left, y, area.Width, area.Bottom - y));
-                    y += size.Height;
-                    _next++;
+                    string line = _lines[_next].Replace("\t", "    ");
+                    if (y + height > area.Bottom && y > area.Top) break;
+                    string piece = line.Substring(_column, Math.Min(perLine, line.Length - _column));
+                    e.Graphics.DrawString(piece, font, Brushes.Black, area.Left, y, StringFormat.GenericTypographic);
+                    y += height;
+                    _column += piece.Length;
+                    if (_column >= line.Length) { _next++; _column = 0; }
                 }
             }
             e.HasMorePages = _next < _lines.Length;
