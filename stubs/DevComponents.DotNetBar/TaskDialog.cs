@@ -78,7 +78,6 @@ namespace DevComponents.DotNetBar
             picture.SizeMode = PictureBoxSizeMode.AutoSize;
             picture.Margin = new Padding(0, 0, 12, 0);
             layout.Controls.Add(picture, 0, 0);
-            layout.SetRowSpan(picture, 2);
 
             int row = 0;
             if (!string.IsNullOrEmpty(info.Header))
@@ -102,6 +101,8 @@ namespace DevComponents.DotNetBar
                 _commandBox.Margin = new Padding(0, 10, 0, 0);
                 layout.Controls.Add(_commandBox, 1, row++);
             }
+
+            layout.SetRowSpan(picture, row);   // the icon beside the rows above the buttons
 
             FlowLayoutPanel buttons = new FlowLayoutPanel();
             buttons.AutoSize = true;
