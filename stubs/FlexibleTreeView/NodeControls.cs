@@ -135,7 +135,7 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 		{
 			string s = GetText(node);
 			Font f = GetFont(node, null);
-			return Padding.Horizontal + (s.Length == 0 ? 0 : TextRenderer.MeasureText(g, s, f, Size.Empty, TextFormatFlags.NoPadding).Width + 2);
+			return Padding.Horizontal + (s.Length == 0 ? 0 : TextRenderer.MeasureText(g, s, f, Size.Empty, TextFormatFlags.NoPadding | TextFormatFlags.NoPrefix).Width + 2);
 		}
 
 		internal override void Draw(Node node, DrawContext c)
@@ -143,7 +143,7 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 			string s = GetText(node);
 			if (s.Length == 0) return;
 			Rectangle r = new Rectangle(c.Bounds.Left + Padding.Left, c.Bounds.Top, c.Bounds.Width - Padding.Horizontal, Tree.RowBaseHeight);
-			TextFormatFlags flags = TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.EndEllipsis | TextFormatFlags.NoPadding;
+			TextFormatFlags flags = TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.EndEllipsis | TextFormatFlags.NoPadding | TextFormatFlags.NoPrefix;
 			if (ContentAlign == ContentAlignment.MiddleRight || ContentAlign == ContentAlignment.TopRight || ContentAlign == ContentAlignment.BottomRight) flags |= TextFormatFlags.Right;
 			else if (ContentAlign == ContentAlignment.MiddleCenter || ContentAlign == ContentAlignment.TopCenter || ContentAlign == ContentAlignment.BottomCenter) flags |= TextFormatFlags.HorizontalCenter;
 			TextRenderer.DrawText(c.Graphics, s, GetFont(node, c), r, GetTextColor(node, c), flags);
@@ -208,14 +208,14 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 
 		internal override int MeasureWidth(Node node, Graphics g)
 		{
-			int w = TextRenderer.MeasureText(g, node.Text, TitleFont(node), Size.Empty, TextFormatFlags.NoPadding).Width + 2;
+			int w = TextRenderer.MeasureText(g, node.Text, TitleFont(node), Size.Empty, TextFormatFlags.NoPadding | TextFormatFlags.NoPrefix).Width + 2;
 			if (!Tree.GetCustomAreaSize(this, node).IsEmpty) w += GlyphSize + 6;
 			return Padding.Horizontal + w;
 		}
 
 		internal Rectangle GlyphBounds(Node node, Rectangle bounds, Graphics g)
 		{
-			int tw = TextRenderer.MeasureText(g, node.Text, TitleFont(node), Size.Empty, TextFormatFlags.NoPadding).Width + 2;
+			int tw = TextRenderer.MeasureText(g, node.Text, TitleFont(node), Size.Empty, TextFormatFlags.NoPadding | TextFormatFlags.NoPrefix).Width + 2;
 			return new Rectangle(bounds.Left + Padding.Left + tw + 3, bounds.Top + (Tree.RowBaseHeight - GlyphSize) / 2, GlyphSize, GlyphSize);
 		}
 
@@ -223,7 +223,7 @@ namespace ARMSoft.FlexibleTreeView.NodeControls
 		{
 			Rectangle r = new Rectangle(c.Bounds.Left + Padding.Left, c.Bounds.Top, c.Bounds.Width - Padding.Horizontal, Tree.RowBaseHeight);
 			TextRenderer.DrawText(c.Graphics, node.Text, TitleFont(node), r, GetTextColor(node, c),
-				TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.NoPadding);
+				TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.NoPadding | TextFormatFlags.NoPrefix);
 			Size custom = Tree.GetCustomAreaSize(this, node);
 			if (custom.IsEmpty) return;
 			Rectangle gl = GlyphBounds(node, c.Bounds, c.Graphics);
