@@ -108,7 +108,9 @@ namespace HHPEditor
                 {
                     try
                     {
-                        Process.Start("http://vendor.example/html_help_workshop.htm");
+                        // Mono cannot hand an address to the shell: on Unix the desktop's opener (xdg-open) takes it.
+                        if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", "http://vendor.example/html_help_workshop.htm");
+                        else Process.Start("http://vendor.example/html_help_workshop.htm");
                     }
                     catch
                     {
@@ -144,7 +146,8 @@ namespace HHPEditor
                         {
                             try
                             {
-                                Process.Start("http://vendor.example/downloadsbapplocale.htm");
+                                if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", "http://vendor.example/downloadsbapplocale.htm");
+                                else Process.Start("http://vendor.example/downloadsbapplocale.htm");
                             }
                             catch
                             {
