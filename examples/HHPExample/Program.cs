@@ -118,8 +118,9 @@ HHPExample options <project.hhp>               the project's options file (.hpro
             bool ok = compiler.CompileHHP();
             Console.WriteLine("pages:");
             foreach (string f in compiler.HtmlFiles) Console.WriteLine("  " + f);
-            if (hhp.Options.ErrorLogFile != null)
-                Console.Write("log:" + Environment.NewLine + File.ReadAllText(Path.Combine(Path.GetDirectoryName(hhpFile), hhp.Options.ErrorLogFile)));
+            string log = hhp.Options.ErrorLogFile == null ? null : Path.Combine(Path.GetDirectoryName(hhpFile), hhp.Options.ErrorLogFile);
+            if (File.Exists(log))   // a compile that stopped before hhc.exe ran wrote none
+                Console.Write("log:" + Environment.NewLine + File.ReadAllText(log));
             Console.WriteLine(ok ? "compiled: " + Path.Combine(Path.GetDirectoryName(hhpFile), hhp.Options.CompiledFile) : "not compiled");
             return ok ? 0 : 1;
         }
