@@ -548,6 +548,7 @@ namespace HtmlEditor
             // Cancel in the save prompt aborts; any other answer continues and replaces the page.
             if (RequestForSaving() == DialogResult.Cancel) return;
             mFileName = string.Empty;   // a name left by Save As must not be loaded over the new page
+            _docTypeString = string.Empty;   // a new page gets the default doctype, not the last page's
             htmlEditorControl.NewPage();
             UpdateCaption();
         }

@@ -312,7 +312,7 @@ namespace HtmlEditor.Tests
         }
 
         [Fact]
-        public void DoctypeStaysInCodeViewAndSavedFile()
+        public void DoctypeStaysInCodeViewAndSavedFileButNotInANewPage()
         {
             const string doctype = "<!DOCTYPE HTML PUBLIC \"-//W3C//DTD HTML 4.01 Transitional//EN\" \"http://www.w3.org/TR/html4/loose.dtd\">";
             string file = NewPage("<p>Hello</p>");
@@ -322,6 +322,13 @@ namespace HtmlEditor.Tests
             Assert.StartsWith(doctype, Code(editor).Text);
             Click(editor, "MenuItemViewDesign_Click");
             Assert.StartsWith(doctype, Save(editor));
+
+            Click(editor, "MenuItemFileNew_Click");
+            Type(Design(editor), "New page");
+            string fresh = Path.Combine(Path.GetDirectoryName(file), "new.htm");
+            AnswerFile(fresh);
+            Assert.DoesNotContain("loose.dtd", Save(editor));
+            Assert.Equal(fresh, Design(editor).FileName);
             Close(editor);
         }
 
