@@ -165,7 +165,7 @@ namespace ScintillaNet
             _owner = owner;
             _document.BeginPrint += delegate
             {
-                _lines = _owner.Text.Replace("\r\n", "\n").Split('\n');
+                _lines = _owner.Text.Replace("\r\n", "\n").Replace("\t", "    ").Split('\n');
                 _next = _column = 0;
             };
             _document.PrintPage += PrintPage;
@@ -224,7 +224,7 @@ namespace ScintillaNet
                 int perLine = Math.Max(1, (int)(area.Width / charWidth));
                 while (_next < _lines.Length)
                 {
-                    string line = _lines[_next].Replace("\t", "    ");
+                    string line = _lines[_next];
                     if (y + height > area.Bottom && y > area.Top) break;
                     string piece = line.Substring(_column, Math.Min(perLine, line.Length - _column));
                     e.Graphics.DrawString(piece, font, Brushes.Black, area.Left, y, StringFormat.GenericTypographic);
