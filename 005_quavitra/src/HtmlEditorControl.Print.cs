@@ -42,9 +42,17 @@ namespace quavitra
       string rest = _printText.Substring(_printPos);
       int chars, lines;
       RectangleF area = e.MarginBounds;
-      e.Graphics.MeasureString(rest, font, area.Size, StringFormat.GenericDefault, out chars, out lines);
+      PrintDocument document = sender as PrintDocument;
+      if (document != null && !document.PrintController.IsPreview)
+      {
+        // Mono's printer (not its preview) draws text in points: the page is drawn in points, its margins converted from hundredths of an inch
+        e.Graphics.PageUnit = GraphicsUnit.Point;
+        area = new RectangleF(area.X * 0.72F, area.Y * 0.72F, area.Width * 0.72F, area.Height * 0.72F);
+      }
+      StringFormat format = new StringFormat(StringFormatFlags.LineLimit);
+      e.Graphics.MeasureString(rest, font, area.Size, format, out chars, out lines);
       if (chars == 0 && rest.Length > 0) chars = 1;
-      e.Graphics.DrawString(rest.Substring(0, chars), font, Brushes.Black, area, StringFormat.GenericDefault);
+      e.Graphics.DrawString(rest.Substring(0, chars), font, Brushes.Black, area, format);
       _printPos += chars;
       e.HasMorePages = _printPos < _printText.Length;
     }
