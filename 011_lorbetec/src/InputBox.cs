@@ -56,6 +56,7 @@ namespace lorbetec
             Label promptLabel = new Label();
             promptLabel.AutoSize = true;
             promptLabel.MaximumSize = new Size(400, 0);
+            promptLabel.UseMnemonic = false;
             promptLabel.Text = MarkupToText(prompt);
             promptLabel.Margin = new Padding(0, 0, 0, 10);
             layout.Controls.Add(promptLabel, 1, 0);

@@ -160,6 +160,7 @@ namespace DevComponents.DotNetBar
             Label l = new Label();
             l.AutoSize = true;
             l.MaximumSize = new Size(420, 0);
+            l.UseMnemonic = false;
             l.Text = text;
             return l;
         }
