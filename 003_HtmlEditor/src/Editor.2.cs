@@ -381,8 +381,10 @@ namespace HtmlEditor
             }
             else if (CurrentViewMode == ViewMode.Code)
             {
-                // In Code view only undo and redo are refreshed here. Cut, copy and paste keep
-                // whatever state they were last given.
+                // In Code view the clipboard, undo and redo states come from the code viewer.
+                MenuItemEditCut.Enabled = this.HtmlCodeViewerCopyEnabled();
+                MenuItemEditCopy.Enabled = this.HtmlCodeViewerCopyEnabled();
+                MenuItemEditPaste.Enabled = this.HtmlCodeViewerPasteEnabled();
                 MenuItemEditUndo.Enabled = this.HtmlCodeViewerUndoEnabled();
                 MenuItemEditRedo.Enabled = this.HtmlCodeViewerRedoEnabled();
             }
