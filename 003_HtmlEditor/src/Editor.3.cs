@@ -211,6 +211,8 @@ namespace HtmlEditor
 
         private void MenuItemViewCode_Click(object sender, System.EventArgs e)
         {
+            if (sender != null && this.CurrentViewMode == ViewMode.Code)
+                return;
             toolStripFormat.Visible = false;
             HtmlCodeViewer.Height = statusStrip.Top - toolStripFormat.Top;
             htmlEditorControl.IsLoaded = true;
@@ -291,10 +293,10 @@ namespace HtmlEditor
                     hDoc.DocumentNode.AppendChild(h);
                 }
                 // The base goes before the first link that has an href, because a base only
-                // affects URLs that come after it. The search covers the whole document, so that
-                // link may also lie outside the head that was found.
+                // affects URLs that come after it. The search covers the whole document; a link
+                // outside the head that was found gets the base appended to that head instead.
                 HtmlNode n = hDoc.DocumentNode.SelectSingleNode("//link[@href]");
-                if (n == null)
+                if (n == null || n.ParentNode != h)
                     h.AppendChild(baseLink);
                 else
                     h.InsertBefore(baseLink, n);

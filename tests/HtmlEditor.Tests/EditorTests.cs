@@ -140,6 +140,7 @@ namespace HtmlEditor.Tests
             Assert.Equal("", (string)code.Tag);
 
             code.Text = code.Text.Replace("two", "three");
+            Get<ToolStripMenuItem>(editor, "MenuItemViewCode").PerformClick();
             Assert.Equal("Dirty", (string)code.Tag);
             Assert.Contains("three", Save(editor));
             Close(editor);
@@ -233,6 +234,7 @@ namespace HtmlEditor.Tests
             Editor.RemoveTempBaseTag(ref kept);
             Assert.Same(own, kept);
             Assert.Contains("<head><base", Editor.SetBaseTag("<p>x</p>", "/d"));
+            Assert.Contains("<head><base", Editor.SetBaseTag("<link href=\"a.css\"><p>x</p>", "/d"));
         }
 
         [Fact]
