@@ -35,14 +35,14 @@ namespace lorbetec
                     break;
             }
             bool useXhtml = defaultUseXhtml;
-            // A known original doctype overrides both defaults. These Contains checks are
-            // case-sensitive.
+            // A known original doctype overrides both defaults. These checks are
+            // case-insensitive.
             if (originalDocTypeString != null && originalDocTypeString.Length > 0)
             {
-                useXhtml = originalDocTypeString.Contains("xhtml");
-                if (originalDocTypeString.Contains("strict"))
+                useXhtml = originalDocTypeString.IndexOf("xhtml", StringComparison.OrdinalIgnoreCase) >= 0;
+                if (originalDocTypeString.IndexOf("strict", StringComparison.OrdinalIgnoreCase) >= 0)
                     dtype = DocType.Strict;
-                else if (originalDocTypeString.Contains("transitional"))
+                else if (originalDocTypeString.IndexOf("transitional", StringComparison.OrdinalIgnoreCase) >= 0)
                     dtype = DocType.Loose;
                 else
                     dtype = DocType.User;

@@ -30,6 +30,12 @@ namespace lorbetec.Tests
             Assert.StartsWith(Html401Strict + "\r\n<html>", html);
             Assert.Contains("<br>", html);
             Assert.DoesNotContain("xhtml", html);
+
+            string xhtmlStrict = "<!DOCTYPE html PUBLIC \"-//W3C//DTD XHTML 1.0 Strict//EN\">";
+            html = xhtmlStrict + "\r\n<html><body><p>a<br>b</p></body></html>";
+            TidyParse.Parse(ref html, DocTypeClassifier.GetDocTypeString(html), "loose", false);
+            Assert.StartsWith(xhtmlStrict, html);
+            Assert.Contains("<br />", html);
         }
 
         [Fact]
