@@ -100,9 +100,9 @@ namespace lorbetec
         {
             bool result = true;
 
-            // The full text, extension included, is normalized here, so the dot of any extension
-            // is replaced and the name always differs from its normalized form.
-            string fileNameWithoutExtension = validatedTextBox.Text;
+            // The name without its extension is normalized here, so the dot of the extension is
+            // kept out of the comparison.
+            string fileNameWithoutExtension = Path.GetFileNameWithoutExtension(validatedTextBox.Text);
             string originalExtension = Path.GetExtension(validatedTextBox.Text);
             string normalizedFilename = NormalizeFilename(fileNameWithoutExtension);
 
@@ -110,8 +110,8 @@ namespace lorbetec
             {
                 result = false;
 
-                // The extension is appended again even though the text already holds it, so
-                // "a.htm" is proposed as "a_htm.htm".
+                // The extension is appended to the normalized name, so "a b.htm" is proposed as
+                // "a_b.htm".
                 normalizedFilename = ProposeFileName(fileNameWithoutExtension + originalExtension, normalizedFilename + originalExtension);
 
                 if (normalizedFilename.Length > 0)
@@ -323,11 +323,12 @@ namespace lorbetec
             myProc.Start();
             // The text is typed into the window that has focus. Typing starts only after Notepad
             // is idle, or has waited at most 5 seconds, so keys are not lost. SendKeys treats
-            // characters such as '+', '^', '%', '~' and braces as commands.
+            // characters such as '+', '^', '%', '~' and braces as commands, so they are enclosed
+            // in braces to be typed literally.
             myProc.WaitForInputIdle(5000);
             if (myProc.Responding)
             {
-                SendKeys.SendWait(textOut);
+                SendKeys.SendWait(Regex.Replace(textOut, @"[+^%~(){}\[\]]", "{$0}"));
             }
         }
 
@@ -456,10 +457,11 @@ namespace lorbetec
             }
             else
             {
-                // When detection throws, nothing is loaded into the document, so the caller gets
-                // an empty document here, while the overload without an encoding loads the file as
-                // UTF-8 instead.
+                // When detection throws, the file is loaded as UTF-8 with meta charset reading
+                // switched off, as in the overload without an encoding.
                 hdoc.OptionReadEncoding = false;
+                hdoc.Load(filename, Encoding.UTF8);
+                encoding = Encoding.UTF8;
             }
 
             return hdoc;
