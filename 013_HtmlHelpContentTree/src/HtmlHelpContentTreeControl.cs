@@ -160,8 +160,9 @@ namespace HtmlHelpContentTree
 		/// </summary>
 		public void TreeRefresh()
 		{
+			List<TOCItem> items = new List<TOCItem>(_toc);
 			((System.Collections.Generic.List<TOCItem>)ftvContentTree.DataBinding.DataSource).Clear();
-			foreach(TOCItem item in _toc)
+			foreach(TOCItem item in items)
 			{
 				((System.Collections.Generic.List<TOCItem>)ftvContentTree.DataBinding.DataSource).Add(item);
 			}
@@ -688,9 +689,8 @@ namespace HtmlHelpContentTree
 			}
 			this.Focus();
 
-			// This assumes a node was selected above. If the container ended up empty,
-			// SelectedNode may be null.
-			ftvContentTree.SelectedNode.EnsureVisible();
+			// If the container ended up empty, SelectedNode may be null.
+			if (ftvContentTree.SelectedNode != null) ftvContentTree.SelectedNode.EnsureVisible();
 			InvokeTreeChanged();
 		}
 
@@ -736,7 +736,8 @@ namespace HtmlHelpContentTree
 		public TOCItem GetTOCItemById(int id)
 		{
 			TOCItem item = null;
-			foreach(TOCItem scan in _toc)
+			if (TOCItems == null) return item;
+			foreach(TOCItem scan in TOCItems)
 			{
 				if (scan.Id == id)
 				{
@@ -800,9 +801,9 @@ namespace HtmlHelpContentTree
 		private List<string> GetHtmlFiles()
 		{
 			List<string> htmlFiles = new List<string>();
-			if (htmlFiles == null) return htmlFiles;
+			if (TOCItems == null) return htmlFiles;
 
-			foreach (TOCItem item in _toc)
+			foreach (TOCItem item in TOCItems)
 			{
 				AddFileToFilelist(item.HtmlFile, htmlFiles);
 			}
