@@ -150,7 +150,7 @@ namespace HtmlHelpContentTree
             {
                 // This is empty-based until an .hhk file is loaded, so relative topic paths
                 // resolve against it.
-                string path = Path.GetDirectoryName(_hhkFile);
+                string path = String.IsNullOrEmpty(_hhkFile) ? string.Empty : Path.GetDirectoryName(_hhkFile);
                 return path;
             }
         }
@@ -671,8 +671,9 @@ namespace HtmlHelpContentTree
         /// </summary>
         public void TreeRefresh()
         {
+            List<IndexItem> items = new List<IndexItem>(_indexList);
             ((List<IndexItem>)ftvIndexTree.DataBinding.DataSource).Clear();
-            foreach (IndexItem item in _indexList)
+            foreach (IndexItem item in items)
             {
                 ((List<IndexItem>)ftvIndexTree.DataBinding.DataSource).Add(item);
             }
