@@ -507,7 +507,9 @@ namespace MultimediaExplorer
                     return System.Drawing.Image.FromFile(imageFilename);
                 using (FileStream stream = new FileStream(imageFilename, FileMode.Open))
                 {
-                    img = System.Drawing.Image.FromStream(stream);
+                    // The image keeps its own in-memory copy of the data, which stays open for the
+                    // image's lifetime.
+                    img = System.Drawing.Image.FromStream(new MemoryStream(new BinaryReader(stream).ReadBytes((int)stream.Length)));
                 }
             }
             return img;
@@ -1090,7 +1092,14 @@ namespace MultimediaExplorer
 
         private void menuItemRename_Click(object sender, EventArgs e)
         {
-            ItemRename();
+            try
+            {
+                ItemRename();
+            }
+            catch (Exception ex)
+            {
+                Utils.ShowErrorMessage(ex, "MultimediaExplorer.menuItemRename_Click");
+            }
         }
 
         private void ItemRename()
@@ -1342,7 +1351,14 @@ namespace MultimediaExplorer
                 {
                     if (pTreeview.SelectedNode != null)
                     {
-                        ItemRename();
+                        try
+                        {
+                            ItemRename();
+                        }
+                        catch (Exception ex)
+                        {
+                            Utils.ShowErrorMessage(ex, "MultimediaExplorer.ftvProjectFolder_KeyUp");
+                        }
                     }
                 }
             }
@@ -1388,6 +1404,9 @@ namespace MultimediaExplorer
                         if (destNode.ObjectType != eDiskObjectType.Folder)
                             return;
                         string fileToPasteName = Path.Combine(destNode.Path.ToString(), sourceFile.Name);
+                        // Dropping a file onto its own folder leaves it where it is.
+                        if (fileToPasteName.ToLower().Equals(sourceFile.FullName.ToLower()))
+                            return;
                         if (File.Exists(fileToPasteName))
                         {
                             result = Utils.ShowMessage(@"This folder already contains " + Path.GetFileName(fileToPasteName) + ".\n\rReplace the existing file?",

@@ -80,7 +80,7 @@ namespace MultimediaExplorer.Tests
 		void Click(string node, string item) { Menu(node, item).PerformClick(); Application.DoEvents(); }
 
 		/// <summary>Answers the next dialog once it shows: the input box with text, the task dialog with a button.</summary>
-		static void Answer(string button, string text = null)
+		static Timer Answer(string button, string text = null)
 		{
 			Timer timer = new Timer { Interval = 50 };
 			timer.Tick += delegate
@@ -93,6 +93,7 @@ namespace MultimediaExplorer.Tests
 				else ((Button)form.Controls.Find(button, true)[0]).PerformClick();
 			};
 			timer.Start();
+			return timer;
 		}
 
 		static IEnumerable<Control> All(Control c) { foreach (Control k in c.Controls) { yield return k; foreach (Control d in All(k)) yield return d; } }
@@ -267,6 +268,14 @@ namespace MultimediaExplorer.Tests
 			Drop(Tree, DragData(Tree, notes), Find("images"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy);
 			Assert.True(File.Exists(Path.Combine(_dir, "images", "notes.txt")));
 			Assert.Equal(DragDropEffects.None, Drop(Tree, DragData(Tree, Find("data.zip")), Find("help.hhp"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy));
+
+			// Onto its own folder: no replace question, and the file stays.
+			Find("images").Expanded = true;
+			Timer replace = Answer("No");
+			Drop(Tree, DragData(Tree, Find("photo.jpg")), Find("images"), eDropPosition.Inside, DragDropEffects.Move | DragDropEffects.Copy);
+			Assert.True(replace.Enabled);
+			replace.Dispose();
+			Assert.True(File.Exists(Path.Combine(_dir, "images", "photo.jpg")));
 		}
 
 		[Fact]
