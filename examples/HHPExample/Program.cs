@@ -1,4 +1,4 @@
-// Example for 012 HHPEditor: one verb per job (read, write, create, compile, language and font lookups, options).
+// Example for HHPEditor: one verb per job (read, write, create, compile, language and font lookups, options).
 using System;
 using System.Collections;
 using System.Drawing;

@@ -1,5 +1,5 @@
 // Stand-in for ARMSoft.FlexibleTreeView: data binding of a flat list into BindableNodes by key and
-// parent fields, written from what 013 HtmlHelpContentTree calls.
+// parent fields, written from what HtmlHelpContentTree calls.
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -1,5 +1,5 @@
 // Stand-in for ARMSoft.FlexibleTreeView: event delegates, event argument classes and enums, written
-// from what 013 HtmlHelpContentTree, 014 MultimediaExplorer and 009 CaptureViewerControl call.
+// from what HtmlHelpContentTree, MultimediaExplorer and CaptureViewerControl call.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -1,5 +1,5 @@
-// Stand-in for ARMSoft.FlexibleTreeView: the tree/list control, written from what 013
-// HtmlHelpContentTree, 014 MultimediaExplorer and 009 CaptureViewerControl call. It draws plainly:
+// Stand-in for ARMSoft.FlexibleTreeView: the tree/list control, written from what
+// HtmlHelpContentTree, MultimediaExplorer and CaptureViewerControl call. It draws plainly:
 // rows with columns, indentation, plus/minus, check boxes, node controls, hosted controls.
 using System;
 using System.Collections;

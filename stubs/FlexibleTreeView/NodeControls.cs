@@ -1,5 +1,5 @@
 // Stand-in for ARMSoft.FlexibleTreeView: node controls (the cell contents of a row), DrawContext and
-// TextHelper, written from what 013 and 014 set and call.
+// TextHelper, written from what HtmlHelpContentTree and MultimediaExplorer set and call.
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -390,13 +390,13 @@ namespace ARMSoft.FlexibleTreeView.Data.Nodes
 
 namespace ARMSoft.FlexibleTreeView.Nodes.NodeProtection
 {
-	/// <summary>Namespace placeholder (imported by 014 DiskManager, nothing used).</summary>
+	/// <summary>Namespace placeholder (imported by MultimediaExplorer's DiskManager, nothing used).</summary>
 	internal static class NodeProtectionNamespace { }
 }
 
 namespace ARMSoft.FlexibleTreeView.Filter
 {
-	/// <summary>Namespace placeholder (imported by 014 DiskManager, nothing used).</summary>
+	/// <summary>Namespace placeholder (imported by MultimediaExplorer's DiskManager, nothing used).</summary>
 	internal static class FilterNamespace { }
 }
 

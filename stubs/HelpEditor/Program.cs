@@ -1,5 +1,5 @@
-// Stand-in for the BrireRen Help Editor, the full version that the installer (006) belongs to. It
-// does only what the Access add-in (002, 007) asks of it, through 012 HHPEditor:
+// Stand-in for the BrireRen Help Editor, the full version that the installer (BrireRenCustomAction) belongs to. It
+// does only what the Access add-in (hgaddin2, zalnolor) asks of it, through HHPEditor:
 //   HelpEditor.exe onlycreatenewhelpproject:"<name>"  the user picks a folder, a new help project
 //       <name>.hhp (with .hhc, .hhk, .hproj) is created there and its full path is written to
 //       standard output; nothing when the user cancels.

@@ -1,5 +1,5 @@
 // Stand-in for ScintillaNet (the Scintilla source-code editor control, native code that cannot be had
-// here): a multi-line TextBox that offers the members 003 HtmlEditor's code view calls, doing the work
+// here): a multi-line TextBox that offers the members HtmlEditor's code view calls, doing the work
 // itself on the source text: undo/redo, find and replace, selection, word wrap, fold/unfold of the
 // HTML's nested blocks, caret navigation back/forward, printing, and the Win32 edit messages
 // WM_CUT/WM_COPY/WM_PASTE/WM_CLEAR/EM_CANPASTE. No syntax colouring.

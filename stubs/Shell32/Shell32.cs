@@ -1,4 +1,4 @@
-// Stand-in for shell32.dll (SHGetFileInfo) behind 014 MultimediaExplorer's Shell32 class: the Windows
+// Stand-in for shell32.dll (SHGetFileInfo) behind MultimediaExplorer's Shell32 class: the Windows
 // shell can't be had, so the icon is drawn here from the name's extension (a page with a coloured
 // band per file type) or, with FILE_ATTRIBUTE_DIRECTORY, a folder (open with SHGFI_OPENICON). Small
 // icons are 16 pixels, large 32. The icon handle is Bitmap.GetHicon's, which the caller copies and

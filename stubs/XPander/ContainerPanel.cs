@@ -1,5 +1,5 @@
 // Stand-in for ARMSoft.Controls.XPander.ContainerPanel: a panel with an optional caption bar (image and
-// Text), a gradient background and a border, with the members 014 MultimediaExplorer sets.
+// Text), a gradient background and a border, with the members MultimediaExplorer sets.
 using System;
 using System.ComponentModel;
 using System.Drawing;

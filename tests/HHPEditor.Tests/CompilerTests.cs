@@ -52,7 +52,7 @@ namespace HHPEditor.Tests
             Page(Path.Combine(dir, "unused.html"), "</head><body>not linked");
             File.WriteAllText(Path.Combine(dir, "style.css"), "body { }");
             File.WriteAllText(Path.Combine(dir, "p.hhc"), Sitemap("index.html"));
-            // The index as 013 writes it: "/" as a character reference, which hhc.exe decodes.
+            // The index as HtmlHelpContentTree writes it: "/" as a character reference, which hhc.exe decodes.
             File.WriteAllText(Path.Combine(dir, "p.hhk"), Sitemap("topics&#47;one.html"));
             File.WriteAllText(Path.Combine(dir, "p.hhp"), "[OPTIONS]\nCompiled file=p.chm\nContents file=p.hhc\nIndex file=p.hhk\n" +
                 "Default topic=index.html\nLanguage=0x407 German (Germany)\nError log file=p.log\n[FILES]\n#include p_files.txt\n" +

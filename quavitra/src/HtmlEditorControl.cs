@@ -88,7 +88,7 @@ namespace quavitra
       AfterLoad();
     }
 
-    /// <summary>Loads a page file (the preview of a saved page, the 014 popup).</summary>
+    /// <summary>Loads a page file (the preview of a saved page, the MultimediaExplorer popup).</summary>
     public void LoadUrl(string path)
     {
       string html;
