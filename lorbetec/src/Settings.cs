@@ -112,6 +112,42 @@ namespace lorbetec
 			}
 		}
 
+		/// <summary>
+		/// Limits deserialization of a setting value to the type of its default value,
+		/// the types its serializable fields hold, and the types of the default's own assembly
+		/// </summary>
+		private sealed class SettingValueBinder : SerializationBinder
+		{
+			private readonly Type _expected;
+			private readonly Hashtable _allowed = new Hashtable();
+
+			public SettingValueBinder(Type expected)
+			{
+				_expected = expected;
+				Allow(expected);
+			}
+
+			private void Allow(Type t)
+			{
+				if (t == null || t.FullName == null || _allowed.ContainsKey(t.FullName)) return;
+				_allowed[t.FullName] = t;
+				if (t.HasElementType) Allow(t.GetElementType());
+				if (t.IsGenericType) foreach (Type argument in t.GetGenericArguments()) Allow(argument);
+				for (Type declaring = t; declaring != null; declaring = declaring.BaseType)
+					foreach (System.Reflection.FieldInfo field in declaring.GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.DeclaredOnly))
+						if (!field.IsNotSerialized) Allow(field.FieldType);
+			}
+
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				if (_allowed.ContainsKey(typeName)) return (Type)_allowed[typeName];
+				Type t = _expected.Assembly.GetType(typeName);
+				if (t != null && _expected.Assembly != typeof(object).Assembly)
+					return t;
+				throw new SerializationException("Unexpected type in setting value: " + typeName);
+			}
+		}
+
 		protected bool _autoSave;
 
 		/// <summary>
@@ -191,6 +227,7 @@ namespace lorbetec
 				else if (DefaultValue is ISerializable || DefaultValue is ValueType || DefaultValue is Array || DefaultValue == null || (DefaultValue.GetType().IsSerializable))
 				{
 					BinaryFormatter Deserializer = new BinaryFormatter();
+					if (DefaultValue != null) Deserializer.Binder = new SettingValueBinder(DefaultValue.GetType());
 					byte [] RawData = CodePage1252.GetBytes(SettingValue);
 					MemoryStream RawStream = new MemoryStream(RawData);
 					try
