@@ -18,7 +18,7 @@ Public Class AccCmdBarControls
         On Error GoTo L0
         Dim lobj As New AccCmdBarControl
         lobj.Init(rctl, vlngIdx)
-        mcolControls.Add(lobj)
+        mcolControls.Add(lobj, CStr(vlngIdx))
 L0:
     End Sub
 
