@@ -358,6 +358,8 @@ L0:
                 Case 1, 2, 3
                     If rfrmActual.BorderStyle = ACTHICK Then
                         mintBorderWidth = nm.iBorderWidth * BORDER_WIDTH_MULTIPLIER
+                    Else
+                        mintBorderWidth = 0
                     End If
                     mintTitleHeight = nm.iCaptionHeight + TITLE_HEIGHT_ADDENDUM
                 Case Else
@@ -451,8 +453,10 @@ L0:
                     vintTop = mintSectionTitleHeight
                     vintTotalHeight = mintHeaderSectionHeight
                 End If
-                vintTop = vintTop + mintSectionTitleHeight
-                vintTotalHeight = vintTotalHeight + mintPageHeaderSectionHeight
+                If mfPageHeaderFooterOn Then
+                    vintTop = vintTop + mintSectionTitleHeight
+                    vintTotalHeight = vintTotalHeight + mintPageHeaderSectionHeight
+                End If
                 vintTop = vintTop + mintSectionTitleHeight
                 vintTotalHeight = vintTotalHeight + mintDetailSectionHeight
             Case ACFOOTER
