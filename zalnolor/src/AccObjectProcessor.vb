@@ -83,6 +83,7 @@ Friend Class AccObjectProcessor
         Dim strFormName As String = ""
         Dim frm As Microsoft.Office.Interop.Access.Form
         Dim sht As Short
+        Dim fOpenedHere As Boolean = False
 
         strFormName = accObject.Name
 
@@ -90,6 +91,7 @@ Friend Class AccObjectProcessor
         frm = OpenedForm(strFormName)
 30:
         If frm Is Nothing Then
+            fOpenedHere = True
 40:
             If vfHidden Then
                 ' This part was added with limited testing.  The DoCmd.Open with the acHidden window mode
@@ -144,13 +146,16 @@ L1:
                 End If
         End Select
         Resume L2
-' Cleanup closes the form by name without saving, whether or not this call opened it. The function
-' still returns whatever frm held.
+' Cleanup closes the form by name without saving only when this call opened it, and then returns
+' Nothing. A form that was already open is left open and returned.
 L2:
         ' Cleanup
         On Error Resume Next
         ' We should close the form which is hidden or in DesignView or in the ADE/MDE
-        CloseForm(strFormName, Microsoft.Office.Interop.Access.AcCloseSave.acSaveNo)
+        If fOpenedHere Then
+            CloseForm(strFormName, Microsoft.Office.Interop.Access.AcCloseSave.acSaveNo)
+            frm = Nothing
+        End If
         GoTo L0
     End Function
 
@@ -479,7 +484,7 @@ L0:
         For intIdx = 0 To rstrCaption.Length - 1
             strChr = rstrCaption.Substring(intIdx, 1)
             If strChr = "&" Then
-                If rstrCaption.Substring(intIdx + 1, 1) = "&" Then
+                If intIdx + 1 < rstrCaption.Length AndAlso rstrCaption.Substring(intIdx + 1, 1) = "&" Then
                     ControlCaptionGet = ControlCaptionGet & strChr
                 End If
             Else
@@ -2231,6 +2236,7 @@ L1:
                         ' Each page is activated before it is read so that it is the page shown.
                         ' In non-design views a hidden page returns Nothing.
                         objTabPageX = TabPageActivate(theControl, lngTabIdx)
+                        If objTabPageX Is Nothing Then Continue For
 
                         strTabPageTabAreaDescription = TabPageCaptionGet(theControl, lngTabIdx, False)
 
