@@ -88,7 +88,7 @@ Public Class GenerateTests
         Dim page As String = File.ReadAllText(Path.Combine(root, "frmCustomers_frm.htm"))
         Assert.Contains("Customers", page)
         Assert.Contains("images/frmCustomers_frm.png", page)
-        For Each pic As String In {"frmCustomers_frm.png", "sfrOrders.png", "tabMain_0.png", "tabMain_1.png", "rptCustomerList_rpt.png"}
+        For Each pic As String In {"frmCustomers_frm.png", "sfrOrders.png", "tabMain.png", "tabMain_0.png", "tabMain_1.png", "txtName.png", "cmdSave.png", "rptCustomerList_rpt.png"}
             Assert.True(File.Exists(Path.Combine(root, "images", pic)), pic)
         Next
         Using bmp As New Drawing.Bitmap(Path.Combine(root, "images", "frmCustomers_frm.png"))

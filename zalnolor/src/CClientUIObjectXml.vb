@@ -162,6 +162,8 @@ Friend Class CClientUIObjectXml
                 
             Case "TabControl"
                 
+                rxmlCtl.PicFullPath = strCtlPicFullPath
+                
                 rcolLocationShifts.Add(rxmlCtl.Left)
                 rcolLocationShifts.Add(rxmlCtl.Top)
                 
@@ -215,6 +217,10 @@ Friend Class CClientUIObjectXml
                 
                 rcolLocationShifts.Remove(rcolLocationShifts.Count)
                 rcolLocationShifts.Remove(rcolLocationShifts.Count)
+                
+            Case Else
+                
+                rxmlCtl.PicFullPath = strCtlPicFullPath
                 
         End Select
 ExitProc:
