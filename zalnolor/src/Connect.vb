@@ -56,8 +56,8 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
     ''' </summary>
     Public Sub OnDisconnection(ByVal RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
         Try
-            Marshal.ReleaseComObject(_applicationObject2)
-            Marshal.ReleaseComObject(_applicationObject)
+            If Not _applicationObject2 Is Nothing Then Marshal.ReleaseComObject(_applicationObject2)
+            If Not _applicationObject Is Nothing Then Marshal.ReleaseComObject(_applicationObject)
         Catch ex As Exception
         End Try
         _applicationObject2 = Nothing
@@ -141,6 +141,8 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                 x = x + 1
             Loop While x <= 15
             button.Mask = ConvertImage.Convert(bmp)
+            bmp.Dispose()
+            il.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -231,7 +233,7 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
     ''' </summary>
     Friend Shared ReadOnly Property CurrentApplication2() As Object
         Get
-            If _applicationObject2 Is Nothing And Not _applicationObject Is Nothing AndAlso Not _applicationObject.CurrentProject Is Nothing And Not _applicationObject.CurrentProject.Connection Is Nothing Then
+            If _applicationObject2 Is Nothing AndAlso Not _applicationObject Is Nothing AndAlso Not _applicationObject.CurrentProject Is Nothing AndAlso Not _applicationObject.CurrentProject.Connection Is Nothing Then
                 _applicationObject2 = GetObject(_applicationObject.CurrentProject.FullName)
             End If
             Return _applicationObject2
