@@ -120,7 +120,9 @@ Module FileExportLogger
                 + General.pstrVersionedFileNameBase _
                 + ".log")
         wMsg = "Log File created: " & logName
+        Call CloseLogFile()
         Call CreateLogEntry("General", wMsg)
+        Call OpenLogFile()
 
     End Sub
     ''' <summary>
