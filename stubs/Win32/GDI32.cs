@@ -116,5 +116,14 @@ namespace Win32
         {
             return Handles.Release(hdc);
         }
+
+        /// <summary>Deletes a bitmap that a DC gave back: the GDI+ image that GetHbitmap made.</summary>
+        public static bool DeleteObject(IntPtr hObject)
+        {
+            return GdipDisposeImage(hObject) == 0;
+        }
+
+        [DllImport("gdiplus")]
+        private static extern int GdipDisposeImage(IntPtr image);
     }
 }

@@ -89,8 +89,12 @@ Public Module ScreenshotHelper
     ''get the handle of the desired window
     IntWnd = CInt(User32.GetForegroundWindow())
 
-    '''Get the whole window
-    rectWindow = User32.GetWindowRectangle(CType(IntWnd, IntPtr))
+    '''Get the whole window, or only its client area
+    If Client Then
+      rectWindow = User32.GetClientRectangle(CType(IntWnd, IntPtr))
+    Else
+      rectWindow = User32.GetWindowRectangle(CType(IntWnd, IntPtr))
+    End If
 
     Return CaptureWindow(IntWnd, Client, 0, 0, rectWindow.Width, rectWindow.Height)
 
@@ -161,6 +165,8 @@ Public Module ScreenshotHelper
 
     ' A zero handle means the bitmap could not be created. Callers must handle a Nothing result.
     If (hBitmap.ToInt32 = 0) Then
+      GDI32.DeleteDC(hdcDest)
+      User32.ReleaseDC(hWndSrc, hdcSrc)
       MessageBox.Show("Incorrect screenshot.")
       Return Nothing
     End If
@@ -206,6 +212,7 @@ Public Module ScreenshotHelper
     User32.ReleaseDC(hWndSrc, hdcSrc)
 
     bm = Bitmap.FromHbitmap(hBitmap)
+    GDI32.DeleteObject(hBitmap)
 
     Return bm
 
