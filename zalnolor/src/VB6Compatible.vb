@@ -9,7 +9,9 @@ Module VB6Compatible
 
     Dim w As New System.Windows.Forms.Form
     ' The temporary form exists only to obtain a Graphics object for the screen DPI.
-    Dim dpieX As Single = w.CreateGraphics.DpiX
+    Dim g As System.Drawing.Graphics = w.CreateGraphics
+    Dim dpieX As Single = g.DpiX
+    g.Dispose()
     w.Dispose()
     ' 1440 twips per inch divided by DPI: 96 DPI gives 15. CInt rounds, so 110 DPI gives 13.
     Return CInt(TWIPS_PER_INCH / dpieX)
@@ -19,7 +21,9 @@ Module VB6Compatible
     ''Returns the height, in twips, of a vertical screen pixel.
 
     Dim w As New System.Windows.Forms.Form
-    Dim dpieY As Single = w.CreateGraphics.DpiY
+    Dim g As System.Drawing.Graphics = w.CreateGraphics
+    Dim dpieY As Single = g.DpiY
+    g.Dispose()
     w.Dispose()
     Return CInt(TWIPS_PER_INCH / dpieY)
   End Function
