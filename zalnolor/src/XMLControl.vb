@@ -530,7 +530,7 @@ Public Class XmlControl
 570: mintTabIndex = zalnolorUtils.ToInteger(lorbetec.Utils.GetXmlAttributeValue(lxmlNode.Attributes("TabIndex")))
 580: If (mstrName.Length = 0) Then
        'give a default name if this control does not have one
-590:   mstrName = DateTime.Now.TimeOfDay.TotalSeconds & "_" & mintTabIndex
+590:   mstrName = DateTime.Now.TimeOfDay.TotalSeconds & "_" & mintTabIndex & "_" & Guid.NewGuid().ToString("N")
 600: End If
 610: lstrVisible = lorbetec.Utils.GetXmlAttributeValue(lxmlNode.Attributes("Visible"))
 620: If lstrVisible.Length > 0 Then
@@ -576,6 +576,7 @@ Public Class XmlControl
 960:         lobjXmlControl.Init(Me.mintLevel + 1, Me)
 970:         lResult = lobjXmlControl.Parse(lxmlNode.OuterXml)
 980:         If lResult <> 0 Then
+               Parse = lResult
 1040:          GoTo ExitFunction
 1060:        Else
                ' adds the control to the collection
@@ -659,7 +660,7 @@ ErrorHandler:
         .WriteEndElement()
       End If
       ' An unnamed control still needs a key for its parent's collection. It gets seconds since
-      ' midnight plus its tab index, for example "37825.5_3".
+      ' midnight, its tab index and a unique suffix.
       .WriteEndElement()
     End With
   End Sub
