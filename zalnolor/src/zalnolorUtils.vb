@@ -502,6 +502,7 @@ ExitHere:
 ' before control returns through ExitHere.
 ErrHandler:
     ErrorHandle(Err, Erl, SQL, "DisconnectedAdoRecordsetCreate", mcstrModuleName)
+    rstReturnADO = Nothing
     Resume ExitHere
     Resume
 End Function
