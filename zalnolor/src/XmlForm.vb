@@ -719,8 +719,9 @@ L1:
                         l_i = l_objControl.Parse(l_objNode.OuterXml)
                         ' A non-zero result from a control's Parse stops loading at once. The
                         ' remaining controls, the bookmark names and the documented items are
-                        ' skipped, and the function returns 0 because no error was raised.
+                        ' skipped, and the function returns that result.
                         If l_i Then
+                            Parse = l_i
                             Exit Function
                         End If
                         l_strName = l_objControl.Name
