@@ -51,21 +51,21 @@ L0:
             ' object is found - for example View menu:
             For Each lctlMnu In lctlMb.Controls
                 Select Case lctlMnu.Id
-                    Case 966 'grid
+                    Case GlobalDefsAndVars.AccCommandBarControls.GRID
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.GRID)
-                    Case 967 'ruler
+                    Case GlobalDefsAndVars.AccCommandBarControls.RULER
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.RULER)
-                    Case 548
+                    Case GlobalDefsAndVars.AccCommandBarControls.TOOLBOX
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.TOOLBOX)
-                    Case 501
+                    Case GlobalDefsAndVars.AccCommandBarControls.FIELD_LIST_WINDOW
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.FIELD_LIST_WINDOW)
-                    Case 556
+                    Case GlobalDefsAndVars.AccCommandBarControls.PAGE_HEADER_FOOTER
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.PAGE_HEADER_FOOTER)
-                    Case 557
+                    Case GlobalDefsAndVars.AccCommandBarControls.FORM_HEADER_FOOTER
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.FORM_HEADER_FOOTER)
-                    Case 574
+                    Case GlobalDefsAndVars.AccCommandBarControls.REPORT_HEADER_FOOTER
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.REPORT_HEADER_FOOTER)
-                    Case 222
+                    Case GlobalDefsAndVars.AccCommandBarControls.PROPERTIES_WINDOW
                         AddCtl(lctlMnu, GlobalDefsAndVars.AccCommandBarControls.PROPERTIES_WINDOW)
                 End Select
             Next
