@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Data;
 using System.IO;
+using System.Reflection;
 using System.Text;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
@@ -134,7 +135,7 @@ namespace lorbetec
 				if (t.HasElementType) Allow(t.GetElementType());
 				if (t.IsGenericType) foreach (Type argument in t.GetGenericArguments()) Allow(argument);
 				for (Type declaring = t; declaring != null; declaring = declaring.BaseType)
-					foreach (System.Reflection.FieldInfo field in declaring.GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.DeclaredOnly))
+					foreach (FieldInfo field in declaring.GetFields(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.DeclaredOnly))
 						if (!field.IsNotSerialized) Allow(field.FieldType);
 			}
 
