@@ -387,12 +387,13 @@ namespace HHPEditor
                 string unallowedChar = HtmlEntity.DeEntitize(pair.Key);
                 // For a non-UTF-8 source, the character is round-tripped through that encoding so
                 // the search text matches what the loaded page holds. A character the encoding
-                // cannot represent becomes its fallback character.
+                // cannot represent comes back as its fallback character ('?'); the page cannot
+                // hold it, and it is not searched for.
                 if ((htmlFileEncoding != null) && htmlFileEncoding != Encoding.UTF8)
                 {
                     byte[] htmlbytes = Encoding.UTF8.GetBytes(unallowedChar);
                     byte[] convbytes = Encoding.Convert(Encoding.UTF8, htmlFileEncoding, htmlbytes);
-                    unallowedChar = htmlFileEncoding.GetString(convbytes);
+                    if (htmlFileEncoding.GetString(convbytes) != unallowedChar) continue;
                 }
                 htmlcontent = htmlcontent.Replace(unallowedChar, pair.Value);
             }
@@ -407,7 +408,8 @@ namespace HHPEditor
                 {
                     byte[] entitybytes = Encoding.UTF8.GetBytes(entityChar);
                     byte[] convbytes = Encoding.Convert(Encoding.UTF8, htmlFileEncoding, entitybytes);
-                    entityChar = htmlFileEncoding.GetString(convbytes);
+                    // As above, a character that the encoding cannot represent is not searched for.
+                    if (htmlFileEncoding.GetString(convbytes) != entityChar) continue;
                 }
                 htmlcontent = htmlcontent.Replace(entityChar, entity);
             }
@@ -586,7 +588,7 @@ namespace HHPEditor
             // Get files from Contents
             string contentsFile = _hhp.Options.ContentsFile;
             // A contents file named without a directory is resolved against the project directory.
-            if (Path.GetDirectoryName(contentsFile).Length == 0)
+            if (contentsFile != null && Path.GetDirectoryName(contentsFile).Length == 0)
                 contentsFile = Path.Combine(Path.GetDirectoryName(_hhp.Filename), contentsFile);
             List<TOCItem> tocItems = HHCParser.ParseHHC(contentsFile);
             foreach (TOCItem toc in tocItems)

@@ -2,6 +2,7 @@ using System;
 using System.Diagnostics;
 using System.Globalization;
 using System.IO;
+using System.Text;
 using System.Threading;
 using HHPEditor;
 using Xunit;
@@ -83,6 +84,14 @@ namespace HHPEditor.Tests
             Run("chmls", "extract \"" + Path.Combine(dir, "p.chm") + "\" /topics/one.html \"" + extracted + "\"");
             Assert.Contains("a - b", File.ReadAllText(extracted));
             Assert.Contains("a \u2013 b", File.ReadAllText(Path.Combine(dir, "topics", "one.html")));
+
+            // A project without a contents file compiles too, and a windows-1252 page keeps its
+            // question marks: the non-breaking hyphen, which that encoding lacks, is not searched for as "?".
+            File.WriteAllText(Path.Combine(dir, "w.html"), "<html><head><meta http-equiv=\"Content-Type\" content=\"text/html; charset=windows-1252\"></head><body><a href=\"w.html?x=1\">Why?</a></body></html>", Encoding.GetEncoding(1252));
+            File.WriteAllText(Path.Combine(dir, "w.hhp"), "[OPTIONS]\nCompiled file=w.chm\nDefault topic=w.html\nError log file=w.log\n[FILES]\nw.html\n");
+            Assert.True(new HHPCompiler(new HHPReader().Read(Path.Combine(dir, "w.hhp"))).CompileHHP());
+            Run("chmls", "extract \"" + Path.Combine(dir, "w.chm") + "\" /w.html \"" + Path.Combine(dir, "w.out") + "\"");
+            Assert.Contains("w.html?x=1\">Why?", File.ReadAllText(Path.Combine(dir, "w.out")));
         }
 
         [Fact]
