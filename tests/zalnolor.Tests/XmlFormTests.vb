@@ -18,7 +18,8 @@ Public Class XmlFormTests
         "</TabPage>" &
         "<TabPage Name=""tab_1"" Text=""Second"" Location=""12, 70"" Size=""290, 170"" TabPageIndex=""1"" />" &
         "</Controls></TabControl>" &
-        "</Controls></Form>"
+        "</Controls>" &
+        "<Documented><Controls><Control Name=""txtB"" Bmk=""txtB"" Caption=""B"" /></Controls></Documented></Form>"
 
     Private Shared Function Loaded() As XmlForm
         AppSettings.RootFolder = Path.GetTempPath()
@@ -40,6 +41,7 @@ Public Class XmlFormTests
         Assert.Equal(0, page.TabPageIndex)
         Dim check As XmlControl = page.Controls("chkC")
         Assert.Same(check, form.GetControl("chkC"))
+        Assert.Equal("txtB", CType(form.DocumentedControls("txtB"), FormHtmlControlDef).ControlName)
 
         form.SortControlsUsingTabIndex()
         Assert.Equal("tab", CType(form.Controls(1), XmlControl).Name)

@@ -781,6 +781,7 @@ L1:
                             Exit For
                         End If
                         l_objDocumentedControl.FormName = Me.Name
+                        Call AddDocumentedControl(l_objDocumentedControl, l_objDocumentedControl.BookmarkName)
                     Next i
                 End If
             End If
