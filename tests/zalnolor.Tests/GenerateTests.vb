@@ -52,6 +52,13 @@ Public Class GenerateTests
         Dim db As String = SampleDatabase()
         Dim customers As String = Path.Combine(db, "Forms", "frmCustomers.txt")
         File.WriteAllText(customers, File.ReadAllText(customers).Replace("HelpContextId =0", "HelpContextId =500"))
+        ' The subform's form gets a tab control whose second page holds a check box.
+        Dim lines As String = Path.Combine(db, "Forms", "frmOrderLines.txt")
+        File.WriteAllText(lines, File.ReadAllText(lines).Replace("        Begin" & vbLf & "            Begin TextBox",
+            "        Begin" & vbLf & "            Begin Tab" & vbLf & "Name =""tabLines""" & vbLf & "Left =3800" & vbLf & "Top =120" & vbLf & "Width =1100" & vbLf & "Height =1000" & vbLf &
+            "Begin" & vbLf & "Begin Page" & vbLf & "Name =""pgA""" & vbLf & "Caption =""A""" & vbLf & "End" & vbLf & "Begin Page" & vbLf & "Name =""pgB""" & vbLf & "Caption =""B""" & vbLf &
+            "Begin" & vbLf & "Begin CheckBox" & vbLf & "Name =""chkB""" & vbLf & "Left =3900" & vbLf & "Top =600" & vbLf & "Width =260" & vbLf & "Height =240" & vbLf & "End" & vbLf & "End" & vbLf &
+            "End" & vbLf & "End" & vbLf & "End" & vbLf & "            Begin TextBox"))
         Dim root As String = Path.Combine(Path.GetDirectoryName(db), "help")
         Directory.CreateDirectory(root)
         Dim hhp As String = Path.Combine(root, "sample.hhp")
@@ -91,6 +98,9 @@ Public Class GenerateTests
         For Each pic As String In {"frmCustomers_frm.png", "sfrOrders.png", "tabMain.png", "tabMain_0.png", "tabMain_1.png", "txtName.png", "cmdSave.png", "rptCustomerList_rpt.png"}
             Assert.True(File.Exists(Path.Combine(root, "images", pic)), pic)
         Next
+        ' The tab control in the subform is found, so its second page is brought to the front
+        ' before its picture is taken.
+        Assert.NotEqual(File.ReadAllBytes(Path.Combine(root, "images", "tabLines_0.png")), File.ReadAllBytes(Path.Combine(root, "images", "tabLines_1.png")))
         Using bmp As New Drawing.Bitmap(Path.Combine(root, "images", "frmCustomers_frm.png"))
             Assert.True(bmp.Width > 400 AndAlso bmp.Height > 300)
         End Using

@@ -775,7 +775,7 @@ Public Class Processor
                     End If
                 Next
                 If Not isOK Then Return Nothing
-                If i * 2 < pathParts.Length Then
+                If i + 2 < pathParts.Length Then
                     If pathParts(i - 1) = "SubForm" Then
                         controls = ctrl.Form.Controls
                     ElseIf pathParts(i - 1) = "SubReport" Then
