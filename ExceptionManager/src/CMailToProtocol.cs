@@ -132,8 +132,8 @@ namespace ExceptionManager
             {
                 string strCommandLine;
                 var _with1 = this;
-                // Only CRLF and spaces are encoded. Other characters, including '&' and '?', are
-                // passed into the link unchanged.
+                // In the subject and body, '%' (first), '&', '#', '?', CRLF and spaces are
+                // percent-encoded, so the mail client reads them back as the text.
                 strCommandLine = "mailto:" + _with1.mstrAddrTo + "?";
                 if (Strings.Len(_with1.mstrAddrCC) > 0)
                     strCommandLine = strCommandLine + "CC=" + _with1.mstrAddrCC + "&";
@@ -141,9 +141,17 @@ namespace ExceptionManager
                     strCommandLine = strCommandLine + "BCC=" + _with1.mstrAddrBCC + "&";
                 // These lines rewrite the stored subject and body in place, so a second Send would
                 // encode them again.
+                _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, "%", "%25");
+                _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, "&", "%26");
+                _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, "#", "%23");
+                _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, "?", "%3f");
                 _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, "\r\n", "%0d%0a");
                 _with1.mstrSubject = Strings.Replace(_with1.mstrSubject, " ", "%20");
                 strCommandLine = strCommandLine + "Subject=" + _with1.mstrSubject + "&";
+                _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, "%", "%25");
+                _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, "&", "%26");
+                _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, "#", "%23");
+                _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, "?", "%3f");
                 _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, "\r\n", "%0d%0a");
                 _with1.mstrBodyText = Strings.Replace(_with1.mstrBodyText, " ", "%20");
                 strCommandLine = strCommandLine + "Body=" + _with1.mstrBodyText;
